@@ -1,0 +1,17 @@
+Option Compare Text
+Option Explicit On
+
+Imports Foxtable
+Imports Foxtable.GlobalProperties
+
+Public Module UserCode
+
+    Public Sub DoubleClick(ByVal e As Foxtable.RowColEventArgs)
+        Dim Dr As Row = Tables("客户选择_Table1").Current
+        Dim Dr1 As Row = Tables("出库单信息").Current
+        ' Name and ID are copied together so the order keeps a matching customer.
+        Dr1.Item("客户名称") = Dr.Item("客户名称")
+        Dr1.Item("客户ID") = Dr.Item("客户ID")
+        Forms("客户选择").Close()
+    End Sub
+End Module
