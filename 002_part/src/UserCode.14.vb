@@ -4,7 +4,6 @@ Imports Foxtable.Command
 Imports System.Data
 Imports System.Web
 Imports System.Web.Mail
-Imports System.Windows
 Imports Foxtable.WinForm
 Imports Foxtable.Upload
 
