@@ -67,7 +67,7 @@ Partial Public Module UserCode
 
             End If
 
-            If c.Item("是否结账") = False Then
+            If c.Item("是否出库") = False Then
                 EE += 1
                 GlobalProperties.Forms("基础数据").Controls("订单未出库").Value = EE
 
@@ -89,7 +89,7 @@ Partial Public Module UserCode
 
             End If
 
-            If c.Item("是否结账") = False Then
+            If c.Item("是否入库") = False Then
                 Y += 1
                 GlobalProperties.Forms("基础数据").Controls("采购未入库").Value = Y
 

@@ -333,7 +333,7 @@ Partial Public Module UserCode
 
         Dim TableRow As Row = Tables("商品报损").Current
         ' Only unaudited rows are unlocked and reopened for editing.
-        If (GlobalProperties.Tables("商品报损").Rows.Count > 0) And (TableRow("是否审核") = False) Then
+        If (GlobalProperties.Tables("商品报损").Rows.Count > 0) AndAlso (TableRow("是否审核") = False) Then
             Tables("商品报损").Current.Locked = False
             Forms("报损管理").Open()
         End If
@@ -648,7 +648,7 @@ Partial Public Module UserCode
     Public Sub Click_ea0cc227(ByVal e As Foxtable.ControlEventArgs)
 
         Dim TableRow As Row = Tables("商品报损").Current
-        If (GlobalProperties.Tables("商品报损").Rows.Count > 0) And (TableRow("是否审核") = False) Then
+        If (GlobalProperties.Tables("商品报损").Rows.Count > 0) AndAlso (TableRow("是否审核") = False) Then
             Tables("商品报损").Current.Locked = False
             Tables("商品报损").Current.Delete()
         End If

@@ -135,7 +135,7 @@ Partial Public Module UserCode
 
         Dim r As Row = tables("入库单信息").Current
         ' Only documents that are not yet reviewed are unlocked and opened for editing.
-        If Tables("入库单信息").Rows.Count > 0 And r("是否审核") = False Then
+        If Tables("入库单信息").Rows.Count > 0 AndAlso r("是否审核") = False Then
             Tables("入库单信息").Current.Locked = False
             Forms("入库单管理").Open()
 
@@ -334,7 +334,7 @@ Partial Public Module UserCode
         Dim r As Row = Tables("库存盘点").Current
         ' Only counts not yet adjusted into stock can be deleted. The row is unlocked first so the
         ' delete can go through.
-        If Tables("库存盘点").Rows.Count > 0 And r("是否调库") = False Then
+        If Tables("库存盘点").Rows.Count > 0 AndAlso r("是否调库") = False Then
             Tables("库存盘点").Current.Locked = False
             Tables("库存盘点").Current.Delete()
         End If

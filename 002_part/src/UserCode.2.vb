@@ -201,7 +201,7 @@ Partial Public Module UserCode
         Dim edrow As Foxtable.Row = Tables("入库单信息").Current
         ' Only unreviewed receipts can be deleted. The row is unlocked first because saved rows
         ' are locked.
-        If Tables("入库单信息").Rows.Count > 0 And edrow.item("是否审核") = False Then
+        If Tables("入库单信息").Rows.Count > 0 AndAlso edrow.item("是否审核") = False Then
             Tables("入库单信息").Current.Locked = False
             Tables("入库单信息").Current.Delete()
         Else

@@ -1,0 +1,34 @@
+Imports Foxtable
+Imports Xunit
+
+' The slips of issue 10: the dashboard counters of 基础数据 and the row-count guards on empty tables.
+Public Class SlipTests
+
+    <Fact>
+    Public Sub UnshippedAndUnreceivedCountersReadTheirOwnFlags()
+        Dim folder = OpenProject()
+        AddRow("出库单信息", "出库单号", 1, "是否结账", False, "是否出库", True)
+        AddRow("出库单信息", "出库单号", 2, "是否结账", False, "是否出库", False)
+        AddRow("入库单信息", "入库单号", 1, "是否结账", False, "是否入库", True)
+        AddRow("入库单信息", "入库单号", 2, "是否结账", False, "是否入库", False)
+        OpenProject("管理员", folder)
+        Dim form = GlobalProperties.Forms("基础数据")
+        Assert.Equal(2, form.Controls("订单未结账").Value)
+        Assert.Equal(1, form.Controls("订单未出库").Value)
+        Assert.Equal(2, form.Controls("采购未结账").Value)
+        Assert.Equal(1, form.Controls("采购未入库").Value)
+    End Sub
+
+    <Theory>
+    <InlineData("Click_1b768567", "已审核单据不能删除!!")>
+    <InlineData("Click_ef01cc11", "已审核单据不能修改!!")>
+    <InlineData("Click_e378b902", Nothing)>
+    <InlineData("Click_ea0cc227", Nothing)>
+    <InlineData("Click_f46c2a1c", Nothing)>
+    Public Sub RowCountGuardHoldsOnAnEmptyTable(handler As String, message As String)
+        OpenProject()
+        Dim texts = Messages(Sub() Host.Raise(handler))
+        Assert.Equal(If(message Is Nothing, New String() {}, {message}), texts)
+    End Sub
+
+End Class
