@@ -25,7 +25,7 @@ Namespace Foxtable
     End Enum
 
     Friend Module Grouping
-        ' The key of a value for a date group: 2026, 3 (quarter), 11 (month), 48 (week), 15 (day).
+        ' The key of a value for a date group: 2026, 3 (quarter), 11 (month), 48 (week), 2026-11-15 (day).
         Function Key(v As Object, dateGroup As DateGroupEnum) As String
             If v Is Nothing OrElse IsDBNull(v) Then Return ""
             If dateGroup = DateGroupEnum.None OrElse TypeOf v IsNot DateTime Then Return CStr(v)
@@ -35,8 +35,13 @@ Namespace Foxtable
                 Case DateGroupEnum.Quarter : Return CStr((d.Month + 2) \ 3)
                 Case DateGroupEnum.Month : Return CStr(d.Month)
                 Case DateGroupEnum.Week : Return CStr(Globalization.CultureInfo.InvariantCulture.Calendar.GetWeekOfYear(d, Globalization.CalendarWeekRule.FirstDay, DayOfWeek.Sunday))
-                Case Else : Return CStr(d.Day)
+                Case Else : Return d.ToString("yyyy-MM-dd")
             End Select
+        End Function
+
+        ' Orders keys as the grid shows them: numbers by value, other text as it is.
+        Function SortKey(keys As IEnumerable(Of String)) As String
+            Return String.Join(ControlChars.Tab, keys.Select(Function(k) If(Integer.TryParse(k, Nothing), k.PadLeft(12), k)))
         End Function
 
         Function Number(v As Object) As Double
@@ -78,17 +83,27 @@ Namespace Foxtable
         Public Property Level As Integer
         Public ReadOnly Values As New Dictionary(Of String, Double)
 
-        ' For each group, one row per distinct key of that group and the groups before it.
+        ' For each group, one row per distinct key of that group and the groups before it, in key
+        ' order. With Upto, a row sums its own key and the keys before it under the same parent.
         Friend Shared Function Compute(rows As List(Of System.Data.DataRow), groups As List(Of SubtotalGroup)) As List(Of SubtotalRow)
             Dim result As New List(Of SubtotalRow)
             For depth As Integer = 0 To groups.Count - 1
                 Dim g = groups(depth)
-                Dim keyOf = Function(r As System.Data.DataRow) String.Join(ControlChars.Tab, groups.Take(depth + 1).Select(Function(x) If(x.GroupOn = "*", "*", Grouping.Key(r(x.GroupOn), x.DateGroup))))
-                For Each grp In rows.GroupBy(keyOf)
+                ' "*" puts every row into one group: the grand total.
+                Dim keysOf = Function(r As System.Data.DataRow) If(g.GroupOn = "*", {"*"}, groups.Take(depth + 1).Select(Function(x) If(x.GroupOn = "*", "*", Grouping.Key(r(x.GroupOn), x.DateGroup))).ToArray())
+                Dim running As New Dictionary(Of String, Double)
+                For Each grp In rows.GroupBy(Function(r) String.Join(ControlChars.Tab, keysOf(r))).OrderBy(Function(x) SortKey(keysOf(x.First())))
                     Dim own = If(g.GroupOn = "*", "", Grouping.Key(grp.First()(g.GroupOn), g.DateGroup))
+                    Dim parent = String.Join(ControlChars.Tab, keysOf(grp.First()).Take(depth))
                     Dim s As New SubtotalRow With {.Caption = String.Format(If(g.Caption, "{0}"), own), .Level = depth}
                     For Each c In g.TotalOn.Split(","c).Select(Function(x) x.Trim())
                         s.Values(c) = grp.Sum(Function(r) Number(r(c)))
+                        If g.Upto Then
+                            Dim sum As Double = 0
+                            running.TryGetValue(parent & ControlChars.Tab & c, sum)
+                            s.Values(c) += sum
+                            running(parent & ControlChars.Tab & c) = s.Values(c)
+                        End If
                     Next
                     result.Add(s)
                 Next
@@ -111,7 +126,7 @@ Namespace Foxtable
         ' The second argument is a date group (年, 季, 月, 周, 日) or else a caption.
         Public Sub AddDef(name As String, text As String)
             Dim g = DateGroupOf(text)
-            Add(New GroupDef With {.Name = name, .DateGroup = g, .Caption = If(g = DateGroupEnum.None, text, text)})
+            Add(New GroupDef With {.Name = name, .DateGroup = g, .Caption = text})
         End Sub
         Public Sub AddDef(name As String, dateGroup As DateGroupEnum, caption As String)
             Add(New GroupDef With {.Name = name, .DateGroup = dateGroup, .Caption = caption})
@@ -142,7 +157,8 @@ Namespace Foxtable
 
     ' Builds a table of the sums of Totals for each distinct key of Groups, with subtotal rows,
     ' proportion columns (组占比 within the first group, 总占比 of the grand total) and growth
-    ' columns (同比 against the same period of the year before, 环比 against the row before).
+    ' columns (同比 against the same keys in the year before, given a Year group; 环比 against the
+    ' period before with the same keys in the groups that are not date groups).
     Public Class GroupTableBuilder
         Private ReadOnly Name As String
         Private ReadOnly Source As DataTable
@@ -172,8 +188,10 @@ Namespace Foxtable
             Dim keys = Function(r As System.Data.DataRow) Groups.Select(Function(g) Grouping.Key(r(g.Name), g.DateGroup)).ToArray()
             Dim grouped = rows.GroupBy(Function(r) String.Join(ControlChars.Tab, keys(r))).
                 Select(Function(x) New With {.Keys = keys(x.First()), .Sums = Totals.Select(Function(s) x.Sum(Function(r) Number(r(s.Name)))).ToArray()}).
-                OrderBy(Function(x) String.Join(ControlChars.Tab, x.Keys.Select(Function(k) k.PadLeft(12)))).ToList()
+                OrderBy(Function(x) SortKey(x.Keys)).ToList()
             Dim grand = Totals.Select(Function(s, i) grouped.Sum(Function(x) x.Sums(i))).ToArray()
+            Dim yearAt = Groups.FindIndex(Function(g) g.DateGroup = DateGroupEnum.Year)
+            Dim series = Function(k As String()) String.Join(ControlChars.Tab, k.Where(Function(v, i) Groups(i).DateGroup = DateGroupEnum.None))
             For Each s In Totals
                 If GroupProportion Then t.Columns.Add(s.Caption & "_组占比", GetType(Double))
                 If GrandProportion Then t.Columns.Add(s.Caption & "_总占比", GetType(Double))
@@ -192,12 +210,13 @@ Namespace Foxtable
                     Dim parent = grouped.Where(Function(y) y.Keys(0) = x.Keys(0)).Sum(Function(y) y.Sums(i))
                     If GroupProportion AndAlso parent <> 0 Then r(c & "_组占比") = x.Sums(i) / parent
                     If GrandProportion AndAlso grand(i) <> 0 Then r(c & "_总占比") = x.Sums(i) / grand(i)
-                    If SamePeriodGrowth Then
-                        Dim year As Integer
-                        Dim same = If(Integer.TryParse(x.Keys(0), year), grouped.FirstOrDefault(Function(y) y.Keys(0) = CStr(year - 1) AndAlso y.Keys.Skip(1).SequenceEqual(x.Keys.Skip(1))), Nothing)
+                    Dim year As Integer
+                    If SamePeriodGrowth AndAlso yearAt >= 0 AndAlso Integer.TryParse(x.Keys(yearAt), year) Then
+                        Dim same = grouped.FirstOrDefault(Function(y) Enumerable.Range(0, Groups.Count).All(Function(k) y.Keys(k) = If(k = yearAt, CStr(year - 1), x.Keys(k))))
                         If same IsNot Nothing AndAlso same.Sums(i) <> 0 Then r(c & "_同比") = (x.Sums(i) - same.Sums(i)) / same.Sums(i)
                     End If
-                    If CircleGrowth AndAlso n > 0 AndAlso grouped(n - 1).Sums(i) <> 0 Then r(c & "_环比") = (x.Sums(i) - grouped(n - 1).Sums(i)) / grouped(n - 1).Sums(i)
+                    Dim before = grouped.Take(n).LastOrDefault(Function(y) series(y.Keys) = series(x.Keys))
+                    If CircleGrowth AndAlso before IsNot Nothing AndAlso before.Sums(i) <> 0 Then r(c & "_环比") = (x.Sums(i) - before.Sums(i)) / before.Sums(i)
                 Next
                 t.Rows.Add(r)
                 ' A subtotal row closes each first-level group, and a total row the table.
@@ -252,7 +271,7 @@ Namespace Foxtable
             Dim rows = Source.BaseTable.Select(Filter)
             Dim hKey = Function(r As System.Data.DataRow) String.Join(ControlChars.Tab, HGroups.Select(Function(g) Grouping.Key(r(g.Name), g.DateGroup)))
             Dim vKey = Function(r As System.Data.DataRow) String.Join("_", VGroups.Select(Function(g) Grouping.Key(r(g.Name), g.DateGroup)))
-            Dim vKeys = rows.Select(vKey).Distinct().OrderBy(Function(k) k).ToList()
+            Dim vKeys = rows.Select(vKey).Distinct().OrderBy(Function(k) SortKey(k.Split("_"c))).ToList()
             Dim valueCols As New List(Of String)
             For Each v In vKeys
                 For Each s In Totals
@@ -263,7 +282,7 @@ Namespace Foxtable
             For Each c In valueCols
                 t.Columns.Add(c, GetType(Double))
             Next
-            For Each grp In rows.GroupBy(hKey).OrderBy(Function(x) x.Key)
+            For Each grp In rows.GroupBy(hKey).OrderBy(Function(x) SortKey(x.Key.Split(ControlChars.Tab)))
                 Dim r = t.NewRow()
                 Dim parts = grp.Key.Split(ControlChars.Tab)
                 For i = 0 To HGroups.Count - 1
