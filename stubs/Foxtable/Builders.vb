@@ -78,17 +78,22 @@ Namespace Foxtable
         Public Property Level As Integer
         Public ReadOnly Values As New Dictionary(Of String, Double)
 
-        ' For each group, one row per distinct key of that group and the groups before it.
+        ' For each group, one row per distinct key of that group and the groups before it ("*": one
+        ' row for all rows). An Upto group's rows run on: each adds the ones before it in its parent.
         Friend Shared Function Compute(rows As List(Of System.Data.DataRow), groups As List(Of SubtotalGroup)) As List(Of SubtotalRow)
             Dim result As New List(Of SubtotalRow)
             For depth As Integer = 0 To groups.Count - 1
                 Dim g = groups(depth)
-                Dim keyOf = Function(r As System.Data.DataRow) String.Join(ControlChars.Tab, groups.Take(depth + 1).Select(Function(x) If(x.GroupOn = "*", "*", Grouping.Key(r(x.GroupOn), x.DateGroup))))
+                Dim keyOf = Function(r As System.Data.DataRow) If(g.GroupOn = "*", "*", String.Join(ControlChars.Tab, groups.Take(depth + 1).Select(Function(x) If(x.GroupOn = "*", "*", Grouping.Key(r(x.GroupOn), x.DateGroup)))))
+                Dim running As New Dictionary(Of String, Double)
                 For Each grp In rows.GroupBy(keyOf)
                     Dim own = If(g.GroupOn = "*", "", Grouping.Key(grp.First()(g.GroupOn), g.DateGroup))
                     Dim s As New SubtotalRow With {.Caption = String.Format(If(g.Caption, "{0}"), own), .Level = depth}
                     For Each c In g.TotalOn.Split(","c).Select(Function(x) x.Trim())
                         s.Values(c) = grp.Sum(Function(r) Number(r(c)))
+                        Dim parent = grp.Key.Substring(0, Math.Max(0, grp.Key.LastIndexOf(ControlChars.Tab))) & ControlChars.Tab & c
+                        If g.Upto AndAlso running.ContainsKey(parent) Then s.Values(c) += running(parent)
+                        running(parent) = s.Values(c)
                     Next
                     result.Add(s)
                 Next
