@@ -9,14 +9,14 @@ Public Class FinanceTests
         Return Messages(Sub() Host.Raise(handler))
     End Function
 
-    Private Shared Function Balance(name As String) As Double
-        Return CDbl(GlobalProperties.DataTables("银行账户信息").Find("[名称] = '" & name & "'")("金额"))
+    Private Shared Function Bank(name As String) As Double
+        Return CDbl(DataTables("银行账户信息").Find("[名称] = '" & name & "'")("金额"))
     End Function
 
     ' Sets "col=value;col=value" on the current row of a grid, as the user types into its fields.
     Private Shared Sub Fill(table As String, fields As String)
         For Each f In fields.Split({";"c}, StringSplitOptions.RemoveEmptyEntries)
-            GlobalProperties.Tables(table).Current(f.Split("="c)(0)) = f.Split("="c)(1)
+            Tables(table).Current(f.Split("="c)(0)) = f.Split("="c)(1)
         Next
     End Sub
 
@@ -24,8 +24,8 @@ Public Class FinanceTests
     Private Shared Function OpenWithDocuments(Optional user As String = "管理员") As String
         Dim folder = OpenProject()
         AddRow("银行账户信息", "名称", "工行", "账号", "001", "金额", 1000.0)
-        AddRow("入库单信息", "入库单号", 7, "欠款金额", 500.0)
-        AddRow("出库单信息", "出库单号", 9, "欠款金额", 500.0)
+        AddRow("入库单信息", "入库单号", 7, "欠款金额", 500.0, "仓库ID", "WH01")
+        AddRow("出库单信息", "出库单号", 9, "欠款金额", 500.0, "仓库ID", "WH01")
         OpenProject(user, folder)
         Return folder
     End Function
@@ -40,8 +40,8 @@ Public Class FinanceTests
     Public Sub PaymentAndReceiptNeedTheirRoles(handler As String, message As String, form As String)
         OpenWithDocuments("仓管员")
         Assert.Equal({message}, Click(handler))
-        If form <> "" Then Assert.False(GlobalProperties.Forms(form).Opened)
-        Assert.Equal(500.0, CDbl(GlobalProperties.DataTables("入库单信息").DataRows(0)("欠款金额")))
+        If form <> "" Then Assert.False(Forms(form).Opened)
+        Assert.Equal(500.0, CDbl(DataTables("入库单信息").DataRows(0)("欠款金额")))
     End Sub
 
     ' Paying a receipt / receiving for an order: debt down, settled when nothing is owed, bank balance
@@ -53,21 +53,21 @@ Public Class FinanceTests
     <InlineData("Click_49e20616", "Click_bfdcaab0", "销售收款", "出库单信息", "出库单号", "出库单号", "收款金额", 600, -100, True, 1600)>
     Public Sub PayOrReceiveSettlesDocumentAndMovesBank(opener As String, saver As String, form As String, doc As String, docNo As String, link As String, amountCol As String, amount As Double, debt As Double, settled As Boolean, balance As Double)
         Dim folder = OpenWithDocuments()
-        GlobalProperties.Tables(doc).Position = 0
+        Tables(doc).Position = 0
         Assert.Empty(Click(opener))
-        Assert.True(GlobalProperties.Forms(form).Opened)
-        GlobalProperties.Tables(form).Current(amountCol) = amount
-        GlobalProperties.Forms(form).Controls("ComboBox3").Value = "工行"
+        Assert.True(Forms(form).Opened)
+        Tables(form).Current(amountCol) = amount
+        Forms(form).Controls("ComboBox3").Value = "工行"
         Assert.Empty(Click(saver))
-        Assert.False(GlobalProperties.Forms(form).Opened)
+        Assert.False(Forms(form).Opened)
         OpenProject("管理员", folder)
-        Dim d = GlobalProperties.DataTables(doc).DataRows.Single()
+        Dim d = DataTables(doc).DataRows.Single()
         Assert.Equal(debt, CDbl(d("欠款金额")))
         Assert.Equal({True, settled}, {CBool(d("是否审核")), CBool(d("是否结账"))})
-        Dim p = GlobalProperties.DataTables(form).DataRows.Single()
+        Dim p = DataTables(form).DataRows.Single()
         Assert.Equal({CDbl(d(docNo)), amount}, {CDbl(p(link)), CDbl(p(amountCol))})
         Assert.Equal("现金", p("支付方式"))
-        Assert.Equal(balance, Balance("工行"))
+        Assert.Equal(balance, Bank("工行"))
     End Sub
 
     <Theory>
@@ -77,13 +77,13 @@ Public Class FinanceTests
         Dim folder = OpenWithDocuments()
         Assert.Empty(Click(opener))
         Fill(table, item & "=房租;" & amountCol & "=150")
-        GlobalProperties.Forms(form).Controls("ComboBox3").Value = "工行"
+        Forms(form).Controls("ComboBox3").Value = "工行"
         Assert.Empty(Click(saver))
-        Assert.False(GlobalProperties.Forms(form).Opened)
+        Assert.False(Forms(form).Opened)
         OpenProject("管理员", folder)
-        Dim p = GlobalProperties.DataTables(table).DataRows.Single()
+        Dim p = DataTables(table).DataRows.Single()
         Assert.Equal({"房租", "150"}, {CStr(p(item)), CStr(p(amountCol))})
-        Assert.Equal(balance, Balance("工行"))
+        Assert.Equal(balance, Bank("工行"))
     End Sub
 
     ' Each save checks its required fields in turn: the first missing one is reported, nothing saved.
@@ -104,27 +104,27 @@ Public Class FinanceTests
     <InlineData("Click_49e4e1dd", "Click_00c871d3", "添加转账", "转账信息", "转出账户=工行;转入账户=工行", "金额不能为空!")>
     Public Sub SaveReportsTheFirstMissingField(opener As String, saver As String, form As String, table As String, fields As String, message As String)
         OpenWithDocuments()
-        GlobalProperties.Tables("入库单信息").Position = 0
-        GlobalProperties.Tables("出库单信息").Position = 0
+        Tables("入库单信息").Position = 0
+        Tables("出库单信息").Position = 0
         Click(opener)
         Fill(table, fields)
         Assert.Equal({message}, Click(saver))
-        Assert.True(GlobalProperties.Forms(form).Opened)
-        Assert.Equal(DataRowState.Added, GlobalProperties.Tables(table).Current.DataRow.RowState)
-        Assert.Equal(1000.0, Balance("工行"))
+        Assert.True(Forms(form).Opened)
+        Assert.Equal(DataRowState.Added, Tables(table).Current.DataRow.RowState)
+        Assert.Equal(1000.0, Bank("工行"))
     End Sub
 
     <Fact>
     Public Sub BankAccountSaveLocksAndStoresIt()
         Dim folder = OpenProject()
         Assert.Empty(Click("Click_0313db2b"))
-        Assert.True(GlobalProperties.Forms("添加账户").Opened)
+        Assert.True(Forms("添加账户").Opened)
         Fill("银行账户信息", "名称=建行;账号=002;金额=300")
         Assert.Empty(Click("Click_e5a1519b"))
-        Assert.True(GlobalProperties.Tables("银行账户信息").Current.Locked)
-        Assert.False(GlobalProperties.Forms("添加账户").Opened)
+        Assert.True(Tables("银行账户信息").Current.Locked)
+        Assert.False(Forms("添加账户").Opened)
         OpenProject("管理员", folder)
-        Assert.Equal(300.0, Balance("建行"))
+        Assert.Equal(300.0, Bank("建行"))
     End Sub
 
     ' A deposit raises the chosen account, a withdrawal lowers it, another type leaves it; the amount
@@ -137,16 +137,16 @@ Public Class FinanceTests
         Dim folder = OpenProject()
         AddRow("银行账户信息", "名称", "工行", "金额", 2000000.0)
         Assert.Empty(Click("Click_09d1d484"))
-        Dim f = GlobalProperties.Forms("添加存取款")
+        Dim f = Forms("添加存取款")
         f.Controls("ComboBox1").Value = type
         f.Controls("TextBox1").Value = "1234567.89"
         f.Controls("ComboBox2").Value = "工行"
         Assert.Empty(Click("Click_cc3fc0a7"))
-        Assert.Equal(balance, Balance("工行"), 2)
-        Assert.True(GlobalProperties.Tables("存取款信息").Current.Locked)
+        Assert.Equal(balance, Bank("工行"), 2)
+        Assert.True(Tables("存取款信息").Current.Locked)
         Assert.False(f.Opened)
         OpenProject("管理员", folder)
-        Dim r = GlobalProperties.DataTables("存取款信息").DataRows.Single()
+        Dim r = DataTables("存取款信息").DataRows.Single()
         Assert.Equal({type, "1234567.89", Today.ToString()}, {CStr(r("操作类型")), CStr(r("金额")), CDate(r("日期")).Date.ToString()})
     End Sub
 
@@ -156,17 +156,17 @@ Public Class FinanceTests
         AddRow("银行账户信息", "名称", "工行", "金额", 2000000.0)
         AddRow("银行账户信息", "名称", "建行", "金额", 500.0)
         Assert.Empty(Click("Click_49e4e1dd"))
-        Dim f = GlobalProperties.Forms("添加转账")
+        Dim f = Forms("添加转账")
         f.Controls("ComboBox1").Value = "工行"
         f.Controls("ComboBox2").Value = "建行"
         f.Controls("TextBox1").Value = "1234567.89"
         Assert.Empty(Click("Click_00c871d3"))
-        Assert.Equal(765432.11, Balance("工行"), 2)
-        Assert.Equal(1235067.89, Balance("建行"), 2)
-        Assert.True(GlobalProperties.Tables("转账信息").Current.Locked)
+        Assert.Equal(765432.11, Bank("工行"), 2)
+        Assert.Equal(1235067.89, Bank("建行"), 2)
+        Assert.True(Tables("转账信息").Current.Locked)
         Assert.False(f.Opened)
         OpenProject("管理员", folder)
-        Dim r = GlobalProperties.DataTables("转账信息").DataRows.Single()
+        Dim r = DataTables("转账信息").DataRows.Single()
         Assert.Equal({"工行", "建行", "1234567.89", Today.ToString()}, {CStr(r("转出账户")), CStr(r("转入账户")), CStr(r("金额")), CDate(r("操作日期")).Date.ToString()})
     End Sub
 
@@ -184,8 +184,8 @@ Public Class FinanceTests
     Public Sub AddButtonStartsARowOnItsForm(handler As String, form As String, table As String, stamped As String)
         OpenProject()
         Assert.Empty(Click(handler))
-        Assert.True(GlobalProperties.Forms(form).Opened)
-        Dim r = GlobalProperties.Tables(table).Current
+        Assert.True(Forms(form).Opened)
+        Dim r = Tables(table).Current
         Assert.Equal(DataRowState.Added, r.DataRow.RowState)
         If stamped <> "" Then Assert.Equal(Today, CDate(r(stamped)).Date)
     End Sub
@@ -201,14 +201,14 @@ Public Class FinanceTests
     <InlineData("Click_49e4e1dd", "Click_17c44ce9", "添加转账", "转账信息")>
     Public Sub CancelDropsTheNewRowAndCloses(opener As String, cancel As String, form As String, table As String)
         OpenWithDocuments()
-        GlobalProperties.Tables("入库单信息").Position = 0
-        GlobalProperties.Tables("出库单信息").Position = 0
-        Dim before = GlobalProperties.DataTables(table).DataRows.Count
+        Tables("入库单信息").Position = 0
+        Tables("出库单信息").Position = 0
+        Dim before = DataTables(table).DataRows.Count
         Click(opener)
-        Assert.Equal(before + 1, GlobalProperties.DataTables(table).DataRows.Count)
+        Assert.Equal(before + 1, DataTables(table).DataRows.Count)
         Assert.Empty(Click(cancel))
-        Assert.Equal(before, GlobalProperties.DataTables(table).DataRows.Count)
-        Assert.False(GlobalProperties.Forms(form).Opened)
+        Assert.Equal(before, DataTables(table).DataRows.Count)
+        Assert.False(Forms(form).Opened)
     End Sub
 
     ' Edit unlocks the current row and opens its form; with no rows nothing opens.
@@ -219,14 +219,14 @@ Public Class FinanceTests
     Public Sub EditUnlocksTheCurrentRow(handler As String, form As String, table As String)
         OpenProject()
         Click(handler)
-        Assert.False(GlobalProperties.Forms(form).Opened)
+        Assert.False(Forms(form).Opened)
         AddRow(table, "金额", 10.0)
-        Dim t = GlobalProperties.Tables(table)
+        Dim t = Tables(table)
         t.Position = 0
         t.Current.Locked = True
         Assert.Empty(Click(handler))
         Assert.False(t.Current.Locked)
-        Assert.True(GlobalProperties.Forms(form).Opened)
+        Assert.True(Forms(form).Opened)
     End Sub
 
     ' Delete removes the current (locked) row; on an empty grid it does nothing.
@@ -238,7 +238,7 @@ Public Class FinanceTests
         OpenProject()
         AddRow(table, "金额", 10.0)
         AddRow(table, "金额", 20.0)
-        Dim t = GlobalProperties.Tables(table)
+        Dim t = Tables(table)
         t.Position = 1
         t.Current.Locked = True
         Assert.Empty(Click(handler))
@@ -260,14 +260,14 @@ Public Class FinanceTests
         OpenProject()
         AddRow(table, field, "甲")
         AddRow(table, field, "乙")
-        Dim f = GlobalProperties.Forms(form)
+        Dim f = Forms(form)
         f.Controls("ComboBox1").Value = field
         f.Controls("TextBox1").Value = "乙"
         Click(handler)
-        Assert.Equal({"乙"}, GlobalProperties.Tables(table).Rows.Select(Function(r) CStr(r(field))))
+        Assert.Equal({"乙"}, Tables(table).Rows.Select(Function(r) CStr(r(field))))
         f.Controls("TextBox1").Value = Nothing
         Click(handler)
-        Assert.Equal(2, GlobalProperties.Tables(table).Rows.Count)
+        Assert.Equal(2, Tables(table).Rows.Count)
     End Sub
 
     ' Subtotal buttons: the subtotal rows' totals, level by level (Upto rows run on).
@@ -301,7 +301,7 @@ Public Class FinanceTests
             AddRow("存取款信息", "日期", CDate(v(0)), "操作类型", v(1), "金额", CDbl(v(2)))
         Next
         Assert.Empty(Click(handler))
-        Dim t = GlobalProperties.Tables(table)
+        Dim t = Tables(table)
         Assert.Equal(totals, String.Join("|", t.Subtotals.Select(Function(s) s.Values(col))))
         Assert.Equal(t.Rows.Count + totals.Split("|"c).Length, t.Rows.Count(True))
     End Sub
@@ -316,13 +316,13 @@ Public Class FinanceTests
     Public Sub ListFormClearsFilterAndOtherForms(form As String, other As String, table As String, col As String, clearsSubtotals As Boolean)
         OpenProject()
         AddRow(table, col, 10.0)
-        Dim t = GlobalProperties.Tables(table)
+        Dim t = Tables(table)
         t.SubtotalGroups.Add(New SubtotalGroup With {.GroupOn = "*", .TotalOn = col})
         t.Subtotal()
         t.Filter = "False"
-        GlobalProperties.Forms(other).Open()
-        Assert.Empty(Messages(Sub() GlobalProperties.Forms(form).Open()))
-        Assert.False(GlobalProperties.Forms(other).Opened)
+        Forms(other).Open()
+        Assert.Empty(Messages(Sub() Forms(form).Open()))
+        Assert.False(Forms(other).Opened)
         Assert.Equal(1, t.Rows.Count)
         Assert.Equal(clearsSubtotals, t.Subtotals.Count = 0)
     End Sub
@@ -334,8 +334,8 @@ Public Class FinanceTests
     Public Sub SummaryButtonOpensItsForm(handler As String, form As String, table As String)
         OpenProject()
         Assert.Empty(Click(handler))
-        Assert.True(GlobalProperties.Forms(form).Opened)
-        Assert.Same(GlobalProperties.Tables(table), GlobalProperties.MainTable)
+        Assert.True(Forms(form).Opened)
+        Assert.Same(Tables(table), MainTable)
     End Sub
 
 End Class

@@ -73,7 +73,7 @@ Partial Public Module UserCode
             Exit Sub
         End If
 
-        Dim value As Single = e.Form.Controls("TextBox1").value
+        Dim value As Double = e.Form.Controls("TextBox1").value
 
         Dim value2 As String = e.Form.Controls("ComboBox2").value
 

@@ -40,7 +40,7 @@ Partial Public Module UserCode
         End If
 
         '计算数据，保存数据到数据表
-        Dim num As Single = e.Form.Controls("TextBox1").value    '金额
+        Dim num As Double = e.Form.Controls("TextBox1").value    '金额
         Dim account1, account2 As String      '账户1（转入账户），账户2（转出账户）
         account1 = e.Form.Controls("ComboBox2").value    '账户1（转入账户）
         account2 = e.Form.Controls("ComboBox1").value    '账户2（转出账户）
