@@ -20,7 +20,7 @@ Public Class FinanceTests
         Next
     End Sub
 
-    ' A bank account, an inbound and an outbound order owing 500, both current in their grids.
+    ' A bank account 工行 holding 1000, an inbound and an outbound order owing 500 (warehouse WH01).
     Private Shared Function OpenWithDocuments(Optional user As String = "管理员") As String
         Dim folder = OpenProject()
         AddRow("银行账户信息", "名称", "工行", "账号", "001", "金额", 1000.0)
