@@ -282,10 +282,10 @@ Public Class FinanceTests
     <InlineData("Click_94d65e33", "转账信息", "金额", "300|120")>
     <InlineData("Click_955d23c1", "转账信息", "金额", "300|350|420")>
     <InlineData("Click_7126c41f", "转账信息", "金额", "350|70")>
-    <InlineData("Click_0c89caf3", "存取款信息", "金额", "1300|500|200|1000|300|500|200|2000")>
-    <InlineData("Click_12da031d", "存取款信息", "金额", "1800|200|1500|300|200|2000")>
-    <InlineData("Click_bce4566b", "存取款信息", "金额", "1800|2000|1500|300|200|2000")>
-    <InlineData("Click_f3800738", "存取款信息", "金额", "1300|1800|2000|1000|300|500|200|2000")>
+    <InlineData("Click_0c89caf3", "存取款信息", "金额", "1300|500|200|300|1000|500|200|2000")>
+    <InlineData("Click_12da031d", "存取款信息", "金额", "1800|200|300|1500|200|2000")>
+    <InlineData("Click_bce4566b", "存取款信息", "金额", "1800|2000|300|1500|200|2000")>
+    <InlineData("Click_f3800738", "存取款信息", "金额", "1300|1800|2000|300|1000|500|200|2000")>
     Public Sub SubtotalButtonsTotalTheirGroups(handler As String, table As String, col As String, totals As String)
         OpenProject()
         For Each p In {"A,张,现金,100", "B,张,转账,200", "A,李,现金,50"}
