@@ -22,6 +22,10 @@ Namespace Foxtable
         Public Shared ProjectPath As String
         Public Shared User As UserInfo
         Public Shared CurrentTable As Table
+        Public Shared MainTable As Table
+        ' The ribbon's buttons (by name, with the handler each runs) and its SystemIdle handler.
+        Friend Shared ReadOnly RibbonButtons As New Dictionary(Of String, RibbonMenu.Button)
+        Friend Shared IdleHandler As String
         Private Shared Parts As New List(Of Assembly)
         Private Shared Connection As SqliteConnection
 
@@ -64,6 +68,16 @@ Namespace Foxtable
                 Next
                 FormList.Add(form)
             Next
+            Dim ribbon = project.Element("Ribbon")
+            If ribbon IsNot Nothing Then
+                IdleHandler = ribbon.@SystemIdle
+                For Each b In ribbon.Elements().Where(Function(x) x.Name.LocalName <> "QAT")
+                    RibbonButtons(b.@Name) = New RibbonMenu.Button With {.Name = b.@Name, .Click = b.@Click}
+                Next
+                For Each b In ribbon.Elements("QAT").Elements()
+                    GlobalProperties.QAT.Items(b.@Name).Click = b.@Command
+                Next
+            End If
             For Each f In project.Element("Forms").Elements("Form").Where(Function(x) x.@AutoOpen = "True")
                 GlobalProperties.Forms(f.@Name).Open()
             Next
@@ -80,7 +94,10 @@ Namespace Foxtable
             RedoStack.Clear()
             Commands.Clear()
             Functions.Clear()
+            RibbonButtons.Clear()
+            IdleHandler = Nothing
             CurrentTable = Nothing
+            MainTable = Nothing
         End Sub
 
         ' Connects 进销存管理 as part 005 asks, creating the database from the .sql file beside it.
@@ -203,6 +220,25 @@ Namespace Foxtable
             If t.DoubleClickHandler IsNot Nothing Then Invoke(t.DoubleClickHandler, New RowColEventArgs(t))
         End Sub
 
+        ' The host is idle: raises the ribbon's SystemIdle.
+        Public Shared Sub Idle()
+            If IdleHandler IsNot Nothing Then Invoke(IdleHandler)
+        End Sub
+
+        ' The user clicks a ribbon button (or check box); a disabled one does nothing.
+        Public Shared Sub RibbonClick(name As String)
+            Dim b = RibbonButtons(name)
+            If b.Enabled Then Invoke(b.Click, New RibbonButtonEventArgs())
+        End Sub
+
+        ' The user clicks a quick-access item: it runs its host command ("Edit.Undo") when enabled.
+        Public Shared Sub QatClick(name As String)
+            Dim b = GlobalProperties.QAT.Items(name)
+            If Not b.Enabled Then Return
+            Dim names = b.Click.Split("."c)
+            GetType(Syscmd).GetNestedType(names(0)).GetMethod(names(1)).Invoke(Nothing, Nothing)
+        End Sub
+
         Friend Class UndoEntry
             Public Table As DataTable
             Public Row As System.Data.DataRow
@@ -320,6 +356,8 @@ Namespace Foxtable
         Public Class Button
             Public Property Name As String
             Public Property Enabled As Boolean = True
+            ' The handler a ribbon button runs, or the host command of a quick-access item.
+            Friend Click As String
         End Class
     End Class
 
@@ -346,11 +384,13 @@ Namespace Foxtable
             End Get
         End Property
 
+        ' Setting the main table shows it and makes it the current table.
         Public Property MainTable As Table
             Get
-                Return Host.CurrentTable
+                Return Host.MainTable
             End Get
             Set(value As Table)
+                Host.MainTable = value
                 Host.CurrentTable = value
             End Set
         End Property
