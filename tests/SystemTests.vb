@@ -231,80 +231,80 @@ Public Class SystemTests
     ' J5: a navigation button opens its form, adds a new row to the table the form edits, shows
     ' the main table, and lists only the documents whose flag is still False.
     <Theory>
-    <InlineData("Click_993da67f", "商品资料", "商品资料", Nothing, Nothing)>
-    <InlineData("Click_f592db0a", "商品资料", "商品资料", Nothing, Nothing)>
-    <InlineData("Click_461b720a", "商品资料", "商品资料", Nothing, Nothing)>
-    <InlineData("Click_57c0cf9a", "商品资料", "商品资料", Nothing, Nothing)>
-    <InlineData("Click_5c2e1c60", "窗口1", "商品资料", Nothing, Nothing)>
-    <InlineData("Click_2f0c6ae0", "商品汇总", "商品资料", Nothing, Nothing)>
-    <InlineData("Click_91ce2f78", "客户跟进", "客户基本资料", Nothing, Nothing)>
-    <InlineData("Click_9cede218", "客户跟进", "客户基本资料", Nothing, Nothing)>
-    <InlineData("Click_1d64616d", "客户信息", "客户基本资料", Nothing, Nothing)>
-    <InlineData("Click_36847584", "客户窗口1", "客户基本资料", Nothing, Nothing)>
-    <InlineData("Click_fbbefc01", "供应商设置", "供应商信息", Nothing, Nothing)>
-    <InlineData("Click_1b943af7", "供应商设置", "供应商信息", Nothing, Nothing)>
-    <InlineData("Click_6294a01f", "员工管理", "员工信息", Nothing, Nothing)>
-    <InlineData("Click_0f83574e", "仓库设置", Nothing, Nothing, Nothing)>
-    <InlineData("Click_15694c8b", "仓库设置", Nothing, Nothing, Nothing)>
-    <InlineData("Click_de1be135", "银行现金管理", Nothing, Nothing, Nothing)>
-    <InlineData("Click_9b1831a1", "商品报溢", "商品报溢", Nothing, Nothing)>
-    <InlineData("Click_9bc789da", "库存盘点", "库存盘点", Nothing, Nothing)>
-    <InlineData("Click_c4d5d486", "商品整合", "商品整合", Nothing, Nothing)>
-    <InlineData("Click_c6527a7c", "商品报损", "商品报损", Nothing, Nothing)>
-    <InlineData("Click_2ba7bbbd", "商品拆分", "商品拆分", Nothing, Nothing)>
-    <InlineData("Click_d147f3a3", "入库单信息", "入库单信息", Nothing, Nothing)>
-    <InlineData("Click_3e572024", "出库单信息", "出库单信息", Nothing, Nothing)>
-    <InlineData("Click_71ad1ad4", "出库单信息", "出库单信息", Nothing, Nothing)>
-    <InlineData("Click_3eb34a05", "调拨信息", "商品调拨", Nothing, Nothing)>
-    <InlineData("Click_a6b615b5", "报损统计", "报损明细", Nothing, Nothing)>
-    <InlineData("Click_67334f3c", "报溢统计", "报溢明细", Nothing, Nothing)>
-    <InlineData("Click_e60f05c9", "盘点统计", "盘点明细", Nothing, Nothing)>
-    <InlineData("Click_46af3193", "调拨统计", "调拨明细", Nothing, Nothing)>
-    <InlineData("Click_3147c5f1", "入库明细统计", "入库单明细", Nothing, Nothing)>
-    <InlineData("Click_ff921837", "出库明细统计", "出库单明细", Nothing, Nothing)>
-    <InlineData("Click_69d3c1fd", "入库单统计", "入库单信息", Nothing, Nothing)>
-    <InlineData("Click_f563490b", "出库单统计", "出库单信息", Nothing, Nothing)>
-    <InlineData("Click_b1fd15b5", "收入统计", "销售收款", Nothing, Nothing)>
-    <InlineData("Click_528dd484", "支出统计", "采购付款", Nothing, Nothing)>
-    <InlineData("Click_43d3148a", "转账汇总", "转账信息", Nothing, Nothing)>
-    <InlineData("Click_923535ee", "添加商品", Nothing, "商品资料", Nothing)>
-    <InlineData("Click_6c0d396b", "添加客户", Nothing, "客户基本资料", Nothing)>
-    <InlineData("Click_4e560bdf", "新增供应商", Nothing, "供应商信息", Nothing)>
-    <InlineData("Click_78ef2f22", "入库单管理", Nothing, "入库单信息", Nothing)>
-    <InlineData("Click_4e8620d2", "入库单管理", Nothing, "入库单信息", Nothing)>
-    <InlineData("Click_0d49bc26", "出库单管理", Nothing, "出库单信息", Nothing)>
-    <InlineData("Click_7a158e6b", "出库单管理", Nothing, "出库单信息", Nothing)>
-    <InlineData("Click_a8b7c0e2", "出库单管理", "出库单明细", "出库单信息", Nothing)>
-    <InlineData("Click_8e6fc881", "拆分管理", Nothing, "商品拆分", Nothing)>
-    <InlineData("Click_905fe24a", "整合管理", Nothing, "商品整合", Nothing)>
-    <InlineData("Click_5281f5b2", "报损管理", Nothing, "商品报损", Nothing)>
-    <InlineData("Click_5c464852", "报溢管理", Nothing, "商品报溢", Nothing)>
-    <InlineData("Click_bf61c9e0", "调拨明细", Nothing, "商品调拨", Nothing)>
-    <InlineData("Click_3565c288", "盘点管理", Nothing, "库存盘点", Nothing)>
-    <InlineData("Click_be2cdfc4", "存取款管理", Nothing, "存取款信息", Nothing)>
-    <InlineData("Click_63da68b9", "银行现金管理", Nothing, "银行账户信息", Nothing)>
-    <InlineData("Click_66ed2666", "支出管理", Nothing, "采购付款", Nothing)>
-    <InlineData("Click_1e4dbfac", "收入管理", Nothing, "销售收款", Nothing)>
-    <InlineData("Click_00a47e6a", "出库单信息", "出库单信息", Nothing, "是否审核")>
-    <InlineData("Click_92a71a4d", "出库单信息", "出库单信息", Nothing, "是否结账")>
-    <InlineData("Click_7128946e", "入库单信息", "入库单信息", Nothing, "是否审核")>
-    <InlineData("Click_807539d2", "入库单信息", "入库单信息", Nothing, "是否结账")>
-    <InlineData("Click_5610f911", "入库单信息", "入库单信息", Nothing, "是否入库")>
-    <InlineData("Click_bb36b45c", "商品拆分", "商品拆分", Nothing, "是否审核")>
-    <InlineData("Click_e0654b15", "商品整合", "商品整合", Nothing, "是否审核")>
-    <InlineData("Click_e8eb6b2e", "商品报损", "商品报损", Nothing, "是否审核")>
-    <InlineData("Click_bc1fad8a", "商品报溢", "商品报溢", Nothing, "是否审核")>
-    <InlineData("Click_6ae6f561", "调拨信息", "商品调拨", Nothing, "是否审核")>
-    <InlineData("Click_3824ea5e", "库存盘点", "库存盘点", Nothing, "是否盘点")>
-    <InlineData("Click_bb762d20", "库存盘点", "库存盘点", Nothing, "是否调库")>
-    Public Sub NavigationOpensModule(handler As String, form As String, main As String, added As String, flag As String)
+    <InlineData("993da67f", "商品资料", "商品资料")>
+    <InlineData("f592db0a", "商品资料", "商品资料")>
+    <InlineData("461b720a", "商品资料", "商品资料")>
+    <InlineData("57c0cf9a", "商品资料", "商品资料")>
+    <InlineData("5c2e1c60", "窗口1", "商品资料")>
+    <InlineData("2f0c6ae0", "商品汇总", "商品资料")>
+    <InlineData("91ce2f78", "客户跟进", "客户基本资料")>
+    <InlineData("9cede218", "客户跟进", "客户基本资料")>
+    <InlineData("1d64616d", "客户信息", "客户基本资料")>
+    <InlineData("36847584", "客户窗口1", "客户基本资料")>
+    <InlineData("fbbefc01", "供应商设置", "供应商信息")>
+    <InlineData("1b943af7", "供应商设置", "供应商信息")>
+    <InlineData("6294a01f", "员工管理", "员工信息")>
+    <InlineData("0f83574e", "仓库设置")>
+    <InlineData("15694c8b", "仓库设置")>
+    <InlineData("de1be135", "银行现金管理")>
+    <InlineData("9b1831a1", "商品报溢", "商品报溢")>
+    <InlineData("9bc789da", "库存盘点", "库存盘点")>
+    <InlineData("c4d5d486", "商品整合", "商品整合")>
+    <InlineData("c6527a7c", "商品报损", "商品报损")>
+    <InlineData("2ba7bbbd", "商品拆分", "商品拆分")>
+    <InlineData("d147f3a3", "入库单信息", "入库单信息")>
+    <InlineData("3e572024", "出库单信息", "出库单信息")>
+    <InlineData("71ad1ad4", "出库单信息", "出库单信息")>
+    <InlineData("3eb34a05", "调拨信息", "商品调拨")>
+    <InlineData("a6b615b5", "报损统计", "报损明细")>
+    <InlineData("67334f3c", "报溢统计", "报溢明细")>
+    <InlineData("e60f05c9", "盘点统计", "盘点明细")>
+    <InlineData("46af3193", "调拨统计", "调拨明细")>
+    <InlineData("3147c5f1", "入库明细统计", "入库单明细")>
+    <InlineData("ff921837", "出库明细统计", "出库单明细")>
+    <InlineData("69d3c1fd", "入库单统计", "入库单信息")>
+    <InlineData("f563490b", "出库单统计", "出库单信息")>
+    <InlineData("b1fd15b5", "收入统计", "销售收款")>
+    <InlineData("528dd484", "支出统计", "采购付款")>
+    <InlineData("43d3148a", "转账汇总", "转账信息")>
+    <InlineData("923535ee", "添加商品", Nothing, "商品资料")>
+    <InlineData("6c0d396b", "添加客户", Nothing, "客户基本资料")>
+    <InlineData("4e560bdf", "新增供应商", Nothing, "供应商信息")>
+    <InlineData("78ef2f22", "入库单管理", Nothing, "入库单信息")>
+    <InlineData("4e8620d2", "入库单管理", Nothing, "入库单信息")>
+    <InlineData("0d49bc26", "出库单管理", Nothing, "出库单信息")>
+    <InlineData("7a158e6b", "出库单管理", Nothing, "出库单信息")>
+    <InlineData("a8b7c0e2", "出库单管理", "出库单明细", "出库单信息")>
+    <InlineData("8e6fc881", "拆分管理", Nothing, "商品拆分")>
+    <InlineData("905fe24a", "整合管理", Nothing, "商品整合")>
+    <InlineData("5281f5b2", "报损管理", Nothing, "商品报损")>
+    <InlineData("5c464852", "报溢管理", Nothing, "商品报溢")>
+    <InlineData("bf61c9e0", "调拨明细", Nothing, "商品调拨")>
+    <InlineData("3565c288", "盘点管理", Nothing, "库存盘点")>
+    <InlineData("be2cdfc4", "存取款管理", Nothing, "存取款信息")>
+    <InlineData("63da68b9", "银行现金管理", Nothing, "银行账户信息")>
+    <InlineData("66ed2666", "支出管理", Nothing, "采购付款")>
+    <InlineData("1e4dbfac", "收入管理", Nothing, "销售收款")>
+    <InlineData("00a47e6a", "出库单信息", "出库单信息", Nothing, "是否审核")>
+    <InlineData("92a71a4d", "出库单信息", "出库单信息", Nothing, "是否结账")>
+    <InlineData("7128946e", "入库单信息", "入库单信息", Nothing, "是否审核")>
+    <InlineData("807539d2", "入库单信息", "入库单信息", Nothing, "是否结账")>
+    <InlineData("5610f911", "入库单信息", "入库单信息", Nothing, "是否入库")>
+    <InlineData("bb36b45c", "商品拆分", "商品拆分", Nothing, "是否审核")>
+    <InlineData("e0654b15", "商品整合", "商品整合", Nothing, "是否审核")>
+    <InlineData("e8eb6b2e", "商品报损", "商品报损", Nothing, "是否审核")>
+    <InlineData("bc1fad8a", "商品报溢", "商品报溢", Nothing, "是否审核")>
+    <InlineData("6ae6f561", "调拨信息", "商品调拨", Nothing, "是否审核")>
+    <InlineData("3824ea5e", "库存盘点", "库存盘点", Nothing, "是否盘点")>
+    <InlineData("bb762d20", "库存盘点", "库存盘点", Nothing, "是否调库")>
+    Public Sub NavigationOpensModule(handler As String, form As String, Optional main As String = Nothing, Optional added As String = Nothing, Optional flag As String = Nothing)
         OpenProject()
         If flag IsNot Nothing Then
             AddRow(main, flag, True)
             AddRow(main, flag, False)
         End If
         Dim count = If(added Is Nothing, 0, GlobalProperties.DataTables(added).DataRows.Count)
-        Host.Raise(handler)
+        Host.Raise("Click_" & handler)
         Assert.True(GlobalProperties.Forms(form).Opened)
         If main IsNot Nothing Then Assert.Same(GlobalProperties.Tables(main), GlobalProperties.MainTable)
         If added IsNot Nothing Then
