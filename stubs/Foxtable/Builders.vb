@@ -83,7 +83,8 @@ Namespace Foxtable
             Dim result As New List(Of SubtotalRow)
             For depth As Integer = 0 To groups.Count - 1
                 Dim g = groups(depth)
-                Dim keyOf = Function(r As System.Data.DataRow) String.Join(ControlChars.Tab, groups.Take(depth + 1).Select(Function(x) If(x.GroupOn = "*", "*", Grouping.Key(r(x.GroupOn), x.DateGroup))))
+                ' A "*" group is the grand total: one group over all rows.
+                Dim keyOf = Function(r As System.Data.DataRow) If(g.GroupOn = "*", "*", String.Join(ControlChars.Tab, groups.Take(depth + 1).Select(Function(x) If(x.GroupOn = "*", "*", Grouping.Key(r(x.GroupOn), x.DateGroup)))))
                 For Each grp In rows.GroupBy(keyOf)
                     Dim own = If(g.GroupOn = "*", "", Grouping.Key(grp.First()(g.GroupOn), g.DateGroup))
                     Dim s As New SubtotalRow With {.Caption = String.Format(If(g.Caption, "{0}"), own), .Level = depth}
