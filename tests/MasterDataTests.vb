@@ -319,7 +319,12 @@ Public Class MasterDataTests
             For Each v In {"T1|WH01", "T2|WH01", "T1|WH02"}
                 If col = "商品类型" Then AddRow("商品资料", col, v.Split("|"c)(0), "仓库ID", v.Split("|"c)(1)) Else AddRow(t.DataTable.Name, col, v.Split("|"c)(0))
             Next
-            If warehouseForm IsNot Nothing Then Forms(warehouseForm).Controls("ComboBox1").Value = "WH01"
+            If warehouseForm IsNot Nothing Then
+                ' A warehouse box bound to the document's header needs a document first.
+                Dim box = Forms(warehouseForm).Controls("ComboBox1")
+                If box.BindingField <> "" Then Tables(box.BindingField.Split("."c)(0)).AddNew()
+                box.Value = "WH01"
+            End If
             Dim root = Tree(form).Nodes.Add("全部")
             Dim n = If(warehouseForm Is Nothing, 0, 1)
             Host.Raise(handler, node:=root.Nodes.Add("T1"))
