@@ -158,7 +158,7 @@ Public Class StockDocumentTests
         Forms("商品报损").Open()
         Tables("商品报损").Position = 1
         Assert.Equal(2, Tables("商品报损_Table2").Rows.Count)
-        Tables("商品报损").Position = -1
+        Tables("商品报损").Filter = "False"
         Assert.Equal(0, Tables("商品报损_Table2").Rows.Count)
     End Sub
 

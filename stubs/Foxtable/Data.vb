@@ -263,7 +263,8 @@ Namespace Foxtable
 
         Public ReadOnly Property Current As Row
             Get
-                If CurrentRow IsNot Nothing AndAlso (CurrentRow.RowState = System.Data.DataRowState.Detached OrElse CurrentRow.RowState = System.Data.DataRowState.Deleted) Then MoveTo(VisibleRows().FirstOrDefault())
+                ' A grid with rows always has a current one: the first, until the user moves it.
+                If CurrentRow Is Nothing OrElse CurrentRow.RowState = System.Data.DataRowState.Detached OrElse CurrentRow.RowState = System.Data.DataRowState.Deleted Then MoveTo(VisibleRows().FirstOrDefault())
                 If CurrentRow Is Nothing Then Return Nothing
                 Return New Row(Me, CurrentRow)
             End Get
