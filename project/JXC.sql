@@ -21,7 +21,6 @@ CREATE TABLE [商品资料] (
     [条形码] TEXT,
     [拼音码] TEXT,
     [仓库ID] TEXT,
-    [存放仓库] TEXT,
     [库存数量] INT,
     [最新进价] DOUBLE,
     [库存总价] DOUBLE

@@ -5,7 +5,7 @@ Imports Xunit
 ' J9-J14: master data (products, customers with follow-ups and contacts, suppliers, warehouses,
 ' employees) and the category trees, through the part-002 handlers as the project file binds them.
 Public Class MasterDataTests
-    Const Goods = "商品编号,商品名称,所属仓库=存放仓库,条形码,拼音码"
+    Const Goods = "商品编号,商品名称,所属仓库=仓库ID,条形码,拼音码"
     Const Clients = "客户名称,联系电话,所属区域,客户类型,客户阶段,客户来源,折扣等级"
     Const Suppliers = "供应商名称,联系人,手机号"
     Const Unsaved = "还有信息未保存,请先保存信息或取消!!"
@@ -180,8 +180,7 @@ Public Class MasterDataTests
     End Sub
 
     <Theory>
-    <InlineData("Click_8db55bf5,Click_45e824b2,Click_fb0ed64e,Click_25c8b84d,Click_391fd7be,Click_4ddc23df,Click_6fb9bc0b,Click_73bb6629,Click_ecc3ebd6", Goods)>
-    <InlineData("Click_15f2fce6", "商品编号,商品名称,所属仓库=仓库ID,条形码,拼音码")>
+    <InlineData("Click_8db55bf5,Click_45e824b2,Click_fb0ed64e,Click_25c8b84d,Click_391fd7be,Click_4ddc23df,Click_6fb9bc0b,Click_73bb6629,Click_ecc3ebd6,Click_15f2fce6", Goods)>
     <InlineData("Click_d5a65878,Click_64289d06", Clients)>
     <InlineData("Click_6ea335b1", Clients & ",客户分类")>
     <InlineData("Click_48e1da1b,Click_b7e150c9", Suppliers)>

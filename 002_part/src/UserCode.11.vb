@@ -71,7 +71,7 @@ Partial Public Module UserCode
                 End If
             Case "所属仓库"
                 If t.Value IsNot Nothing Then
-                    FilterString = "存放仓库 = '" & t.Value.ToString().Replace("'", "''") & "'"
+                    FilterString = "仓库ID = '" & t.Value.ToString().Replace("'", "''") & "'"
                 Else
                     Tables("商品资料").ApplyFilter = False
                 End If

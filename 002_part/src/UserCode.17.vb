@@ -61,8 +61,7 @@ Partial Public Module UserCode
 
             Case "所属仓库"
                 If ctl1.Value IsNot Nothing Then
-                    ' This choice filters on the column 存放仓库, not a column named after the choice.
-                    strTemp = "存放仓库 = '" & CStr(ctl1.Value).Replace("'", "''") & "'"
+                    strTemp = "仓库ID = '" & CStr(ctl1.Value).Replace("'", "''") & "'"
                 Else
                     Tables("商品资料").ApplyFilter = False
                 End If

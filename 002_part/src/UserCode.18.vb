@@ -30,9 +30,7 @@ Partial Public Module UserCode
                     End If
                 Case "所属仓库"
                     If .Value IsNot Nothing Then
-                        ' The 所属仓库 choice filters on the 存放仓库 column, not a column of the same
-                        ' name.
-                        filter = "存放仓库 = '" & Replace(.Value & "", "'", "''") & "'"
+                        filter = "仓库ID = '" & Replace(.Value & "", "'", "''") & "'"
                     Else
                         GlobalProperties.Tables("商品资料").ApplyFilter = False
                     End If

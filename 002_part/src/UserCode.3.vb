@@ -185,8 +185,7 @@ Sub Click_25c8b84d(ByVal e As Foxtable.ControlEventArgs)
             End If
         Case "所属仓库"
             If txtKey.Value IsNot Nothing Then
-                ' The menu item "所属仓库" filters on the column 存放仓库.
-                FilterText = "存放仓库 = '" & txtKey.Value & "'"
+                FilterText = "仓库ID = '" & txtKey.Value & "'"
             Else
                 Tables("商品资料").ApplyFilter = False
             End If

@@ -288,7 +288,7 @@ Partial Public Module UserCode
                 End If
             Case "所属仓库"
                 If K.Value IsNot Nothing Then '第二个查询条件
-                    StrTemp = "存放仓库 = '" & CStr(K.Value).Replace("'", "''") & "'"
+                    StrTemp = "仓库ID = '" & CStr(K.Value).Replace("'", "''") & "'"
                 Else '当两个插入框都为空时,显示所有资料
                     GlobalProperties.Tables("商品资料").ApplyFilter = False
                 End If

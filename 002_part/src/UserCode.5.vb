@@ -255,7 +255,7 @@ Partial Public Module UserCode
 
             Case "所属仓库"
                 If Cr.Value IsNot Nothing Then
-                    sl = "存放仓库 = '" & Replace(Cr.Value, "'", "''") & "'"
+                    sl = "仓库ID = '" & Replace(Cr.Value, "'", "''") & "'"
                 Else
                     GlobalProperties.Tables("商品资料").ApplyFilter = False
                 End If

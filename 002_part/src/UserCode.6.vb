@@ -28,7 +28,7 @@ Partial Public Module UserCode
 
             Case "所属仓库"
                 If textbox1.Value IsNot Nothing Then
-                    filter = "存放仓库 = '" & textbox1.Value & "'"
+                    filter = "仓库ID = '" & textbox1.Value & "'"
                 Else
                     GlobalProperties.Tables("商品资料").ApplyFilter = False
                 End If

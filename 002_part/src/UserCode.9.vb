@@ -119,9 +119,8 @@ Partial Public Module UserCode
                     Tables("商品资料").ApplyFilter = False
                 End If
             Case "所属仓库"
-                ' The 所属仓库 choice maps to the 存放仓库 column, not a column of the same name.
                 If tj.Value IsNot Nothing Then
-                    str = "存放仓库 = '" & tj.Value & "'"
+                    str = "仓库ID = '" & tj.Value & "'"
                 Else
                     Tables("商品资料").ApplyFilter = False
                 End If
@@ -299,7 +298,7 @@ Partial Public Module UserCode
                 End If
             Case "所属仓库"
                 If tj.Value IsNot Nothing Then
-                    str = "存放仓库 = '" & tj.Value & "'"
+                    str = "仓库ID = '" & tj.Value & "'"
                 Else
                     Tables("商品资料").ApplyFilter = False
                 End If
