@@ -46,7 +46,7 @@ Public Class DocumentTests
         Assert.False(f.Controls("Button7").Enabled)
         f.Controls("TextBox1").Value = 5
         head("仓库ID") = "WH01"
-        f.Controls("TextBox6").Value = 30
+        f.Controls("TextBox6").Value = 1234567.89
         Host.Raise("Click_830d00df")
         Host.DoubleClick("供应商选择_Table1")
         Assert.Equal("甲供|3", Values(head.DataRow, "供应商,供应商ID"))
@@ -58,14 +58,14 @@ Public Class DocumentTests
         Assert.Equal("P1|P1名|红|L|个|2.5|1|5|2.5", Values(line, "货品编号,货品名称,颜色,规格,单位,单价,数量,采购单ID,总金额"))
         line("数量") = 4
         Assert.Equal(10.0, line("总金额"))
-        Assert.Equal("30", f.Controls("TextBox7").Text)
+        Assert.Equal("1234567.89", f.Controls("TextBox7").Text)
         Assert.Equal({"已保存!!"}, Messages(Sub() Host.Raise("Click_5508aed7")))
         Host.Raise("Click_657fff2d")
         Host.Raise("Click_14e9fcc3")
         Assert.Equal(14, Stock("P1", "WH01"))
         SaveAll()
         OpenProject("管理员", folder)
-        Assert.Equal("5|30|30|True|True|甲供", Values(DataTables("入库单信息").DataRows.Single(), "入库单号,实付总金额,欠款金额,是否审核,是否入库,供应商"))
+        Assert.Equal("5|1234567.89|1234567.89|True|True|甲供", Values(DataTables("入库单信息").DataRows.Single(), "入库单号,实付总金额,欠款金额,是否审核,是否入库,供应商"))
         Assert.Equal("4|10", Values(DataTables("入库单明细").DataRows.Single(), "数量,总金额"))
         Assert.Equal(14, Stock("P1", "WH01"))
     End Sub

@@ -284,7 +284,7 @@ Partial Public Module UserCode
         Dim row As Foxtable.DataRow
         Dim Row2 As Row
         Dim PID As String
-        Dim money As Single
+        Dim money As Double
         PID = CStr(e.Form.Controls("TextBox1").value)
 
 
@@ -293,7 +293,7 @@ Partial Public Module UserCode
         Row2 = GlobalProperties.Tables("入库单信息").Current
         If row IsNot Nothing Then
 
-            money = CSng(e.Form.Controls("TextBox7").value)
+            money = CDbl(e.Form.Controls("TextBox7").value)
             Row2("实付总金额") = money
             ' The amount owed starts equal to the amount payable.
             Row2("欠款金额") = money
