@@ -9,10 +9,6 @@ Namespace Foxtable
     Public Enum AggregateEnum
         Sum
         Total = Sum
-        Count
-        Average
-        Max
-        Min
     End Enum
 
     Public Enum DateGroupEnum
@@ -169,7 +165,6 @@ Namespace Foxtable
         Public Property GrandProportion As Boolean
         Public Property SamePeriodGrowth As Boolean
         Public Property CircleGrowth As Boolean
-        Public Property Filter As String = ""
 
         Public Sub New(name As String, source As DataTable)
             Me.Name = name
@@ -184,7 +179,7 @@ Namespace Foxtable
             For Each s In Totals
                 t.Columns.Add(s.Caption, GetType(Double))
             Next
-            Dim rows = Source.BaseTable.Select(Filter)
+            Dim rows = Source.BaseTable.Select()
             Dim keys = Function(r As System.Data.DataRow) Groups.Select(Function(g) Grouping.Key(r(g.Name), g.DateGroup)).ToArray()
             Dim grouped = rows.GroupBy(Function(r) String.Join(ControlChars.Tab, keys(r))).
                 Select(Function(x) New With {.Keys = keys(x.First()), .Sums = Totals.Select(Function(s) x.Sum(Function(r) Number(r(s.Name)))).ToArray()}).
@@ -256,7 +251,6 @@ Namespace Foxtable
         Public Property VerticalTotal As Boolean
         Public Property HorizontalProportion As Boolean
         Public Property VerticalProportion As Boolean
-        Public Property Filter As String = ""
 
         Public Sub New(name As String, source As DataTable)
             Me.Name = name
@@ -268,7 +262,7 @@ Namespace Foxtable
             For Each g In HGroups
                 t.Columns.Add(g.Caption, GetType(String))
             Next
-            Dim rows = Source.BaseTable.Select(Filter)
+            Dim rows = Source.BaseTable.Select()
             Dim hKey = Function(r As System.Data.DataRow) String.Join(ControlChars.Tab, HGroups.Select(Function(g) Grouping.Key(r(g.Name), g.DateGroup)))
             Dim vKey = Function(r As System.Data.DataRow) String.Join("_", VGroups.Select(Function(g) Grouping.Key(r(g.Name), g.DateGroup)))
             Dim vKeys = rows.Select(vKey).Distinct().OrderBy(Function(k) SortKey(k.Split("_"c))).ToList()

@@ -182,7 +182,7 @@ Namespace Foxtable
         End Sub
     End Class
 
-    ' A grid: a view over a data table with its own filter, sort and current row.
+    ' A grid: a view over a data table with its own filter and current row.
     Public Class Table
         Public ReadOnly Property Name As String
         Public ReadOnly DataTable As DataTable
@@ -236,15 +236,6 @@ Namespace Foxtable
             Set(value As Boolean)
                 Applied = value
                 Refresh()
-            End Set
-        End Property
-
-        Public Property Sort As String
-            Get
-                Return View.Sort
-            End Get
-            Set(value As String)
-                View.Sort = value
             End Set
         End Property
 

@@ -135,15 +135,7 @@ Namespace Foxtable.WinForm
         Inherits Control
     End Class
 
-    Public Class DateTimePicker
-        Inherits Control
-    End Class
-
     Public Class CheckBox
-        Inherits Control
-    End Class
-
-    Public Class RadioButton
         Inherits Control
     End Class
 

@@ -269,7 +269,6 @@ Namespace Foxtable
     Public Enum UserTypeEnum
         User
         Administrator
-        Developer
     End Enum
 
     Public Class UserInfo
@@ -309,9 +308,6 @@ Namespace Foxtable
                 Return Host.TableList(name)
             End Get
         End Property
-        Public Function Contains(name As String) As Boolean
-            Return Host.TableList.ContainsKey(name)
-        End Function
         Public Function GetEnumerator() As IEnumerator(Of Table) Implements IEnumerable(Of Table).GetEnumerator
             Return Host.TableList.Values.ToList().GetEnumerator()
         End Function
