@@ -302,33 +302,19 @@ Namespace Foxtable
     End Class
 
     Public Class TableCollection
-        Implements IEnumerable(Of Table)
         Default Public ReadOnly Property Item(name As String) As Table
             Get
                 Return Host.TableList(name)
             End Get
         End Property
-        Public Function GetEnumerator() As IEnumerator(Of Table) Implements IEnumerable(Of Table).GetEnumerator
-            Return Host.TableList.Values.ToList().GetEnumerator()
-        End Function
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
     End Class
 
     Public Class DataTableCollection
-        Implements IEnumerable(Of DataTable)
         Default Public ReadOnly Property Item(name As String) As DataTable
             Get
                 Return Host.DataTableList(name)
             End Get
         End Property
-        Public Function GetEnumerator() As IEnumerator(Of DataTable) Implements IEnumerable(Of DataTable).GetEnumerator
-            Return Host.DataTableList.Values.ToList().GetEnumerator()
-        End Function
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
     End Class
 
     Public Class FormCollection
