@@ -10,12 +10,6 @@ Public Class DocumentTests
         AddRow("商品资料", "商品编号", code, "商品名称", code & "名", "商品类型", type, "颜色", "红", "规格", "L", "单位", "个", "最新进价", 2.5, "仓库ID", warehouse, "库存数量", stock)
     End Sub
 
-    ' The stock of a product in a warehouse (-1: no such row).
-    Private Shared Function Stock(code As String, warehouse As String) As Integer
-        Dim r = DataTables("商品资料").Find("商品编号 = '" & code & "' And 仓库ID = '" & warehouse & "'")
-        Return If(r Is Nothing, -1, CInt(r("库存数量")))
-    End Function
-
     ' Makes the grid's current row the one whose column holds the value.
     Private Shared Sub Pick(table As String, col As String, value As Object)
         Tables(table).Position = Tables(table).Rows.ToList().FindIndex(Function(r) CStr(r(col)) = CStr(value))

@@ -11,10 +11,6 @@ Public Class StockDocumentTests
         AddRow("商品资料", "商品编号", code, "商品名称", "名" & code, "商品类型", type, "仓库ID", wh, "库存数量", stock, "最新进价", 2.5)
     End Sub
 
-    Private Shared Function Stock(code As String, wh As String) As Integer
-        Return CInt(DataTables("商品资料").Find("商品编号 = '" & code & "' And 仓库ID = '" & wh & "'")("库存数量"))
-    End Function
-
     ' Types the document number and warehouse on the manage form.
     Private Shared Sub Header(form As String, number As Integer)
         Forms(form).Controls("TextBox1").Value = number

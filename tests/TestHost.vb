@@ -35,6 +35,12 @@ Public Module TestHost
         Return r
     End Function
 
+    ' The stock of a product in a warehouse (-1: no such row).
+    Public Function Stock(code As String, warehouse As String) As Integer
+        Dim r = GlobalProperties.DataTables("商品资料").Find("商品编号 = '" & code & "' And 仓库ID = '" & warehouse & "'")
+        Return If(r Is Nothing, -1, CInt(r("库存数量")))
+    End Function
+
     ' Runs the action and returns the text of each message box it showed, closing them.
     Public Function Messages(action As Action) As List(Of String)
         Dim texts As New List(Of String)
