@@ -32,24 +32,28 @@ Public Class DocumentTests
     Public Sub InboundOrder_NewPickSaveApproveConfirm_AddsStock()
         Dim folder = OpenProject()
         Product("P1", "饮料", "WH01", 10)
+        AddRow("商品资料", "商品编号", "P2", "仓库ID", "WH01", "最新进价", 1234557.89)
         AddRow("供应商信息", "供应商ID", 3, "供应商名称", "甲供")
         OpenProject("管理员", folder)
         Host.Raise("Click_b3f7ae46")
         Dim f = Forms("入库单管理"), head = Tables("入库单信息").Current
         Assert.Equal(Today, CDate(head("日期")).Date)
         Assert.False(f.Controls("Button7").Enabled)
-        f.Controls("TextBox1").Value = 5
+        Assert.Equal(1, f.Controls("TextBox1").Value)
         head("仓库ID") = "WH01"
-        f.Controls("TextBox6").Value = 1234567.89
         Host.Raise("Click_830d00df")
         Host.DoubleClick("供应商选择_Table1")
         Assert.Equal("甲供|3", Values(head.DataRow, "供应商,供应商ID"))
         Assert.False(Forms("供应商选择").Opened)
-        Host.Raise("Click_5b1fefc7")
-        Host.DoubleClick("出入库商品_Table1")
+        For Each code In {"P2", "P1"}
+            Host.Raise("Click_5b1fefc7")
+            Pick("出入库商品_Table1", "商品编号", code)
+            Host.DoubleClick("出入库商品_Table1")
+        Next
         Assert.False(Forms("出入库商品").Opened)
-        Dim line = DataTables("入库单明细").DataRows.Single()
-        Assert.Equal("P1|P1名|红|L|个|2.5|1|5|2.5", Values(line, "货品编号,货品名称,颜色,规格,单位,单价,数量,采购单ID,总金额"))
+        Dim line = DataTables("入库单明细").DataRows.Last()
+        Assert.Equal("P1|P1名|红|L|个|2.5|1|1|2.5", Values(line, "货品编号,货品名称,颜色,规格,单位,单价,数量,采购单ID,总金额"))
+        Assert.Equal(1234560.39, head("实付总金额"))
         line("数量") = 4
         Assert.Equal(10.0, line("总金额"))
         Assert.Equal("1234567.89", f.Controls("TextBox7").Text)
@@ -59,8 +63,8 @@ Public Class DocumentTests
         Assert.Equal(14, Stock("P1", "WH01"))
         SaveAll()
         OpenProject("管理员", folder)
-        Assert.Equal("5|1234567.89|1234567.89|True|True|甲供", Values(DataTables("入库单信息").DataRows.Single(), "入库单号,实付总金额,欠款金额,是否审核,是否入库,供应商"))
-        Assert.Equal("4|10", Values(DataTables("入库单明细").DataRows.Single(), "数量,总金额"))
+        Assert.Equal("1|1234567.89|1234567.89|True|True|甲供", Values(DataTables("入库单信息").DataRows.Single(), "入库单号,实付总金额,欠款金额,是否审核,是否入库,供应商"))
+        Assert.Equal("1,4", Shown("入库单明细", "数量"))
         Assert.Equal(14, Stock("P1", "WH01"))
     End Sub
 
@@ -74,9 +78,8 @@ Public Class DocumentTests
         Dim f = Forms("出库单管理"), head = Tables("出库单信息").Current
         Assert.Equal(Today, CDate(head("日期")).Date)
         Assert.False(f.Controls("Button7").Enabled)
-        f.Controls("TextBox1").Value = 7
+        Assert.Equal(1, f.Controls("TextBox1").Value)
         head("调出仓库") = "WH01"
-        f.Controls("TextBox6").Value = 40
         Host.Raise("Click_e55c0c69")
         Host.DoubleClick("客户选择_Table1")
         Assert.Equal("乙客|8", Values(head.DataRow, "客户名称,客户ID"))
@@ -85,17 +88,17 @@ Public Class DocumentTests
         Host.DoubleClick("出库商品_Table1")
         Assert.False(Forms("出库商品").Opened)
         Dim line = DataTables("出库单明细").DataRows.Single()
-        Assert.Equal("P1|P1名|红|L|个|2.5|1|7|2.5", Values(line, "货品编号,货品名称,颜色,规格,单位,单价,数量,出库单号,总金额"))
+        Assert.Equal("P1|P1名|红|L|个|2.5|1|1|2.5", Values(line, "货品编号,货品名称,颜色,规格,单位,单价,数量,出库单号,总金额"))
         line("数量") = 3
         Assert.Equal(7.5, line("总金额"))
-        Assert.Equal("40", f.Controls("TextBox7").Text)
+        Assert.Equal("7.5", f.Controls("TextBox7").Text)
         Assert.Equal({"已保存!!"}, Messages(Sub() Host.Raise("Click_c57621f6")))
         Host.Raise("Click_49e20616")
         Host.Raise("Click_456806bc")
         Assert.Equal(7, Stock("P1", "WH01"))
         SaveAll()
         OpenProject("管理员", folder)
-        Assert.Equal("7|40|40|True|True|乙客", Values(DataTables("出库单信息").DataRows.Single(), "出库单号,实收总金额,欠款金额,是否审核,是否出库,客户名称"))
+        Assert.Equal("1|7.5|7.5|True|True|乙客", Values(DataTables("出库单信息").DataRows.Single(), "出库单号,实收总金额,欠款金额,是否审核,是否出库,客户名称"))
         Assert.Equal("3|7.5", Values(DataTables("出库单明细").DataRows.Single(), "数量,总金额"))
         Assert.Equal(7, Stock("P1", "WH01"))
     End Sub
@@ -216,19 +219,21 @@ Public Class DocumentTests
         Assert.False(Forms(form).Controls("Button8").Enabled)
     End Sub
 
-    ' 新增 inside the document form: a new dated document, no lines shown yet, buttons for editing.
+    ' 新增 inside the document form: a new dated document numbered after the last one, no lines
+    ' shown yet, buttons for editing.
     <Theory>
     <InlineData("Click_eee8d054", "入库单管理", "入库单信息", "日期", "入库单明细", "采购单ID")>
     <InlineData("Click_53498bce", "出库单管理", "出库单信息", "日期", "出库单明细", "出库单号")>
     <InlineData("Click_5b06ab64", "调拨明细", "商品调拨", "调拨日期", "调拨明细", "调拨单号")>
     Public Sub NewDocumentInTheForm(handler As String, form As String, table As String, dateCol As String, lines As String, lineNum As String)
         OpenProject()
+        AddRow(table, dateCol, Today)
         AddRow(lines, lineNum, 1)
         Dim c = Forms(form).Controls
         c("Button4").Enabled = False
         c("Button5").Enabled = False
         Host.Raise(handler)
-        Assert.Equal(1, Tables(table).Rows.Count)
+        Assert.Equal(2, c("TextBox1").Value)
         Assert.Equal(Today, CDate(Tables(table).Current(dateCol)).Date)
         Assert.Equal(0, Tables(lines).Rows.Count)
         Assert.Equal({True, True, False, False}, {c("Button4").Enabled, c("Button5").Enabled, c("Button7").Enabled, c("Button8").Enabled})

@@ -340,9 +340,9 @@ Public Class MasterDataTests
     <InlineData("Click_9b3e598b", "WH01 小计|WH02 小计|P1 小计|P2 小计|P1 小计|总计")>
     Public Sub ProductSummarySubtotalsStock(handler As String, captions As String)
         OpenProject()
-        AddRow("商品资料", "仓库ID", "WH01", "商品编号", "P1", "库存数量", 2, "库存总价", 20.0)
-        AddRow("商品资料", "仓库ID", "WH01", "商品编号", "P2", "库存数量", 3, "库存总价", 30.0)
-        AddRow("商品资料", "仓库ID", "WH02", "商品编号", "P1", "库存数量", 4, "库存总价", 40.0)
+        AddRow("商品资料", "仓库ID", "WH01", "商品编号", "P1", "库存数量", 2, "最新进价", 10)
+        AddRow("商品资料", "仓库ID", "WH01", "商品编号", "P2", "库存数量", 3, "最新进价", 10)
+        AddRow("商品资料", "仓库ID", "WH02", "商品编号", "P1", "库存数量", 4, "最新进价", 10)
         Forms("商品资料").Open()
         Host.Raise("Click_2f0c6ae0")
         Assert.False(Forms("商品资料").Opened)
@@ -353,18 +353,34 @@ Public Class MasterDataTests
         Assert.Equal(90.0, subs.Last().Values("库存总价"))
     End Sub
 
+    ' 添加商品: the boxes show the row's columns; saved, the same product goes into another
+    ' warehouse once. 修改商品 opens on the product's warehouse and stock, so a rename keeps them.
     <Fact>
-    Public Sub CopyProductIntoAnotherWarehouseOnce()
+    Public Sub AddProductIntoTwoWarehousesThenRenameIt()
         Dim folder = OpenProject()
-        AddRow("商品资料", "仓库ID", "WH01", "商品编号", "P1", "库存数量", 2)
-        Tables("商品资料").Position = 0
+        Host.Raise("Click_923535ee")
+        Dim c = Forms("添加商品").Controls
+        c("TextBox1").Value = "P1"
+        c("ComboBox2").Value = "个"
+        Tables("商品资料").Current("商品名称") = "水"
+        Tables("商品资料").Current("商品类型") = "饮料"
         Assert.Equal({"存放仓库不能为空!"}, Messages(Sub() Host.Raise("Click_d216cb91")))
-        Forms("修改商品").Controls("ComboBox6").Value = "WH02"
-        Forms("修改商品").Controls("NumericComboBox3").Value = 7
+        c("ComboBox6").Value = "WH01"
+        c("NumericComboBox3").Value = 2
+        Host.Raise("Click_267aca41")
+        c("ComboBox6").Value = "WH02"
+        c("NumericComboBox3").Value = 7
         Assert.Empty(Messages(Sub() Host.Raise("Click_d216cb91")))
         Assert.Equal({"此仓库已经有此种商品!"}, Messages(Sub() Host.Raise("Click_d216cb91")))
         OpenProject("管理员", folder)
-        Assert.Equal({"WH01 P1 2", "WH02 P1 7"}, DataTables("商品资料").DataRows.Select(Function(r) r("仓库ID") & " " & r("商品编号") & " " & r("库存数量")))
+        Assert.Equal({"WH01 P1 2 个", "WH02 P1 7 个"}, DataTables("商品资料").DataRows.Select(Function(r) r("仓库ID") & " " & r("商品编号") & " " & r("库存数量") & " " & r("单位")))
+        Host.Raise("Click_993da67f")
+        Host.Raise("Click_aa929170")
+        Assert.Equal({"WH01", "2"}, {Forms("修改商品").Controls("ComboBox6").Text, Forms("修改商品").Controls("NumericComboBox3").Text})
+        Tables("商品资料").Current("商品名称") = "纯净水"
+        Host.Raise("Click_250c0f86")
+        OpenProject("管理员", folder)
+        Assert.Equal("纯净水 2", DataTables("商品资料").DataRows.Select(Function(r) r("商品名称") & " " & r("库存数量")).First())
     End Sub
 
     <Fact>

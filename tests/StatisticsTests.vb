@@ -113,7 +113,7 @@ Public Class StatisticsTests
     ' J30: subtotal rows per group (and per nested group) and a grand total, counted by Rows.Count(True).
     <Theory>
     <InlineData("Click_7a00e5af", "商品资料", "仓库ID,商品编号", "WH01,A1", "WH02,A2", "库存数量", "WH01 小计=11|WH02 小计=5|总计=16")>
-    <InlineData("Click_8a4144c9", "商品资料", "仓库ID,商品编号", "WH01,A1", "WH02,A2", "库存总价", "A1 小计=11|A2 小计=5|总计=16")>
+    <InlineData("Click_8a4144c9", "商品资料", "仓库ID,商品编号", "WH01,A1", "WH02,A2", "库存数量", "A1 小计=11|A2 小计=5|总计=16")>
     <InlineData("Click_9b3e598b", "商品资料", "仓库ID,商品编号", "WH01,A1", "WH02,A2", "库存数量", "WH01 小计=11|WH02 小计=5|A1 小计=11|A2 小计=5|总计=16")>
     <InlineData("Click_8606563a", "入库单信息", "入库单类型,供应商ID", "采购,1", "退货,2", "欠款金额", "采购 小计=11|退货 小计=5|总计=16")>
     <InlineData("Click_666b5af4", "入库单信息", "入库单类型,供应商ID", "采购,1", "退货,2", "实付总金额", "1 小计=11|2 小计=5|总计=16")>

@@ -41,16 +41,19 @@ Public Class SystemTests
         Assert.True(Nav("入库管理").Enabled AndAlso Nav("仓库设置").Visible AndAlso Nav("财务管理").Enabled)
     End Sub
 
-    ' J3: the 授权 form shows modules and users; ticking users writes the row's 用户; save.
+    ' J3: the 授权 form shows the modules the database ships and the users; ticking users writes
+    ' the row's 用户; save.
     <Fact>
     Public Sub PermissionEditorTicksUsersAndSaves()
         Dim folder = OpenProject()
-        AddRow("授权", "模块", "入库管理")
-        AddRow("授权", "模块", "基础数据", "子模块", "仓库设置", "用户", "仓管员")
+        Dim seeded = GlobalProperties.DataTables("授权").Find("子模块 = '仓库设置'")
+        seeded("用户") = "仓管员"
+        seeded.Save()
         Host.Raise("Click_73249eaa")
         Dim form = GlobalProperties.Forms("授权")
         Dim tv1 As WinForm.TreeView = form.Controls("TreeView1"), tv2 As WinForm.TreeView = form.Controls("TreeView2")
-        Assert.Equal({"入库管理", "基础数据", "基础数据\仓库设置"}, tv1.AllNodes.Select(Function(n) n.FullPath))
+        Assert.Equal({"系统提醒", "基础数据", "入库管理", "出库管理", "库存管理", "财务管理", "统计报表", "系统管理"}, tv1.Nodes.Select(Function(n) n.Text))
+        Assert.Equal(17, tv1.Nodes("基础数据").Nodes.Count)
         Assert.Equal({"仓管员", "仓管员\仓管员"}, tv2.AllNodes.Select(Function(n) n.FullPath))
         Dim subNode = tv1.Nodes("基础数据").Nodes("仓库设置")
         tv1.SelectedNode = subNode
@@ -63,7 +66,7 @@ Public Class SystemTests
         Dim userNode = tv2.Nodes("仓管员").Nodes("仓管员")
         userNode.Checked = True
         Host.Raise("AfterCheckNode_1d2c75eb", node:=userNode)
-        Dim row = GlobalProperties.DataTables("授权").Find("模块 = '入库管理'")
+        Dim row = GlobalProperties.DataTables("授权").Find("模块 = '入库管理' And 子模块 Is Null")
         Assert.Null(Users(row))
         tv2.Focused = True
         Host.Raise("AfterCheckNode_1d2c75eb", node:=userNode)
@@ -71,7 +74,7 @@ Public Class SystemTests
         Host.Raise("Click_de1673eb")
         Assert.False(form.Opened)
         OpenProject("管理员", folder)
-        Assert.Equal("仓管员", Users(GlobalProperties.DataTables("授权").Find("模块 = '入库管理'")))
+        Assert.Equal("仓管员", Users(GlobalProperties.DataTables("授权").Find("模块 = '入库管理' And 子模块 Is Null")))
         ' Unticking every user clears 用户.
         Host.Raise("Click_73249eaa")
         tv1 = GlobalProperties.Forms("授权").Controls("TreeView1")
@@ -91,25 +94,22 @@ Public Class SystemTests
     <Fact>
     Public Sub PermissionEditorRenamesNodesAndCancels()
         OpenProject()
-        AddRow("授权", "模块", "入库管理")
-        AddRow("授权", "模块", "基础数据")
-        AddRow("授权", "模块", "基础数据", "子模块", "仓库设置")
         Host.Raise("Click_73249eaa")
         Dim tv1 As WinForm.TreeView = GlobalProperties.Forms("授权").Controls("TreeView1")
         Dim t = GlobalProperties.DataTables("授权")
         Dim node = tv1.Nodes("基础数据")
         Assert.Equal({"此模块已经存在!"}, Messages(Sub() Host.Raise("AfterEditNode_ef18c5d1", node:=node, newText:="入库管理")))
-        Assert.Equal(2, t.Select("模块 = '基础数据'").Count)
+        Assert.Equal(18, t.Select("模块 = '基础数据'").Count)
         Host.Raise("AfterEditNode_ef18c5d1", node:=node, newText:="资料")
-        Assert.Equal(2, t.Select("模块 = '资料'").Count)
+        Assert.Equal(18, t.Select("模块 = '资料'").Count)
         Assert.Equal("资料", node.Name)
         Dim subNode = node.Nodes("仓库设置")
-        Assert.Equal({"此子模块已经存在!"}, Messages(Sub() Host.Raise("AfterEditNode_ef18c5d1", node:=subNode, newText:="仓库设置")))
-        Host.Raise("AfterEditNode_ef18c5d1", node:=subNode, newText:="商品资料管理")
-        Assert.NotNull(t.Find("模块 = '资料' And 子模块 = '商品资料管理'"))
+        Assert.Equal({"此子模块已经存在!"}, Messages(Sub() Host.Raise("AfterEditNode_ef18c5d1", node:=subNode, newText:="商品资料管理")))
+        Host.Raise("AfterEditNode_ef18c5d1", node:=subNode, newText:="仓库")
+        Assert.NotNull(t.Find("模块 = '资料' And 子模块 = '仓库'"))
         Host.Raise("Click_b001fe14")
         Assert.False(GlobalProperties.Forms("授权").Opened)
-        Assert.Equal(2, t.Select("模块 = '基础数据'").Count)
+        Assert.Equal(18, t.Select("模块 = '基础数据'").Count)
         Assert.NotNull(t.Find("子模块 = '仓库设置'"))
     End Sub
 

@@ -33,6 +33,7 @@ Namespace Foxtable
         Friend ReadOnly Locks As New HashSet(Of System.Data.DataRow)
         Private ReadOnly Wrappers As New Dictionary(Of System.Data.DataRow, DataRow)
         Public DataColChangedHandler As String
+        Friend ReadOnly AutoNumbers As New List(Of String)
 
         Public Sub New(name As String, table As System.Data.DataTable)
             Me.Name = name
@@ -45,6 +46,9 @@ Namespace Foxtable
             ' Logical columns of a new row start as False.
             For Each c As System.Data.DataColumn In BaseTable.Columns
                 If c.DataType Is GetType(Boolean) Then e.Row(c) = False
+            Next
+            For Each c In AutoNumbers
+                e.Row(c) = Host.NextNumber(Me, c)
             Next
         End Sub
 
@@ -95,6 +99,10 @@ Namespace Foxtable
             For i As Integer = 1 To count
                 r = BaseTable.NewRow()
                 BaseTable.Rows.Add(r)
+                ' Every grid over this table shows the new row, whatever its filter.
+                For Each t In Host.TableList.Values.Where(Function(x) x.DataTable Is Me)
+                    t.Pinned.Add(r)
+                Next
             Next
             Return Wrap(r)
         End Function
@@ -139,6 +147,8 @@ Namespace Foxtable
                 Return Convert.ChangeType(0, t)
             End Get
             Set(value As Object)
+                ' An expression column is computed by the host: writing it changes nothing.
+                If BaseRow.Table.Columns(col).Expression <> "" Then Return
                 Dim t = BaseRow.Table.Columns(col).DataType
                 If value Is Nothing OrElse IsDBNull(value) OrElse (TypeOf value Is String AndAlso CStr(value) = "" AndAlso t IsNot GetType(String)) Then
                     BaseRow(col) = DBNull.Value
@@ -188,7 +198,7 @@ Namespace Foxtable
         Public ReadOnly DataTable As DataTable
         Friend ReadOnly View As System.Data.DataView
         Private CurrentRow As System.Data.DataRow
-        Private ReadOnly Pinned As New List(Of System.Data.DataRow)
+        Friend ReadOnly Pinned As New List(Of System.Data.DataRow)
         Private FilterText As String = ""
         Private Applied As Boolean = True
         Public CurrentChangedHandler As String
@@ -274,7 +284,6 @@ Namespace Foxtable
 
         Public Function AddNew() As Row
             Dim r = DataTable.AddNew().BaseRow
-            Pinned.Add(r)
             MoveTo(r)
             Return New Row(Me, r)
         End Function
@@ -388,7 +397,7 @@ Namespace Foxtable
         Public Function Clone() As Row
             Dim copy = Table.AddNew()
             For Each c As System.Data.DataColumn In DataRow.BaseRow.Table.Columns
-                If c.ColumnName <> "_Identify" Then copy.DataRow.BaseRow(c) = DataRow.BaseRow(c)
+                If c.ColumnName <> "_Identify" AndAlso c.Expression = "" Then copy.DataRow.BaseRow(c) = DataRow.BaseRow(c)
             Next
             Return copy
         End Function

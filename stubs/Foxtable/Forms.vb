@@ -82,10 +82,16 @@ Namespace Foxtable.WinForm
         Public Property SelectedIndex As Integer = -1
         ' "Table.Column": the value shows that column of the table's current row.
         Public Property BindingField As String = ""
+        ' "Table.Column": the value is that column's sum over the rows the table shows.
+        Public Property SummaryField As String = ""
         Private StoredValue As Object
 
         Public Property Value As Object
             Get
+                If SummaryField <> "" Then
+                    Dim parts = SummaryField.Split("."c)
+                    Return GlobalProperties.Tables(parts(0)).Rows.Sum(Function(r) CDbl(r(parts(1))))
+                End If
                 If BindingField <> "" Then
                     Dim parts = BindingField.Split("."c)
                     Dim row = GlobalProperties.Tables(parts(0)).Current

@@ -40,8 +40,15 @@ Namespace Foxtable
             Next
             User = UserList.First(Function(u) u.Name = userName)
             Connect()
+            ' A data table's events and its columns that the host itself fills: AutoNumber columns
+            ' (numbered when a row is added) and expression columns (computed, not stored).
             For Each d In project.Element("DataTables").Elements("DataTable")
-                DataTableList(d.@Name).DataColChangedHandler = d.@DataColChanged
+                Dim table = DataTableList(d.@Name)
+                table.DataColChangedHandler = d.@DataColChanged
+                For Each c In d.Elements("DataCol")
+                    If c.@AutoNumber = "True" Then table.AutoNumbers.Add(c.@Name)
+                    If c.@Expression IsNot Nothing Then table.BaseTable.Columns.Add(c.@Name, GetType(Double), c.@Expression)
+                Next
             Next
             For Each t In project.Element("Tables").Elements("Table")
                 TableList(t.@Name).CurrentChangedHandler = t.@CurrentChanged
@@ -57,7 +64,13 @@ Namespace Foxtable
                     control.Name = c.@Name
                     control.Form = form
                     For Each a In c.Attributes().Where(Function(x) x.Name.LocalName <> "Name" AndAlso x.Name.LocalName <> "Type" AndAlso x.Name.LocalName <> "Table")
-                        If a.Name.LocalName = "BindingField" Then control.BindingField = a.Value Else control.Handlers(a.Name.LocalName) = a.Value
+                        If a.Name.LocalName = "BindingField" Then
+                            control.BindingField = a.Value
+                        ElseIf a.Name.LocalName = "SummaryField" Then
+                            control.SummaryField = a.Value
+                        Else
+                            control.Handlers(a.Name.LocalName) = a.Value
+                        End If
                     Next
                     If TypeOf control Is WinForm.Grid Then
                         Dim grid As New Table(form.Name & "_" & control.Name, DataTableList(c.@Table))
@@ -142,6 +155,16 @@ Namespace Foxtable
                 TableList(name) = New Table(name, table)
             Next
         End Sub
+
+        ' The next number of an AutoNumber column: the highest saved or loaded, plus one.
+        Friend Shared Function NextNumber(table As DataTable, col As String) As Integer
+            Using cmd = Connection.CreateCommand()
+                cmd.CommandText = "Select Max([" & col & "]) From [" & table.Name & "]"
+                Dim saved = cmd.ExecuteScalar()
+                Dim loaded = table.BaseTable.Compute("Max([" & col & "])", "")
+                Return Math.Max(If(IsDBNull(saved), 0, CInt(saved)), If(IsDBNull(loaded), 0, CInt(loaded))) + 1
+            End Using
+        End Function
 
         Friend Shared Sub Save(table As DataTable, rows As System.Data.DataRow())
             If rows.Length > 0 Then table.Adapter.Update(rows)
@@ -262,7 +285,9 @@ Namespace Foxtable
             If entry Is Nothing Then Return
             RedoStack.Remove(entry)
             If entry.WasAdded Then entry.Table.BaseTable.Rows.Add(entry.Row)
-            entry.Row.ItemArray = entry.Values
+            For Each c As System.Data.DataColumn In entry.Table.BaseTable.Columns
+                If c.Expression = "" Then entry.Row(c) = entry.Values(c.Ordinal)
+            Next
         End Sub
     End Class
 
