@@ -1,7 +1,9 @@
+Imports System.Linq
 Imports Foxtable
 Imports Xunit
 
-' The slips of issue 10: the dashboard counters of 基础数据 and the row-count guards on empty tables.
+' The slips of issues 10 and 16: the dashboard counters of 基础数据, the row-count guards on empty
+' tables, the backup's file and the customer added from the navigation form.
 Public Class SlipTests
 
     <Fact>
@@ -29,6 +31,23 @@ Public Class SlipTests
         OpenProject()
         Dim texts = Messages(Sub() Host.Raise(handler))
         Assert.Equal(If(message Is Nothing, New String() {}, {message}), texts)
+    End Sub
+
+    ' The user types a path into the backup's save dialog and saves.
+    <Fact>
+    Public Sub BackupCopiesTheDatabase()
+        Dim folder = OpenProject(), copy = folder & "b.mdb"
+        Using timer As New Windows.Forms.Timer With {.Interval = 50}
+            AddHandler timer.Tick, Sub()
+                                       For Each f In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).Where(Function(x) x.GetType().Name = "DialogForm").ToList()
+                                           f.Controls.OfType(Of Windows.Forms.ComboBox).First(Function(c) c.Text.EndsWith(".mdb")).Text = copy
+                                           f.AcceptButton.PerformClick()
+                                       Next
+                                   End Sub
+            timer.Start()
+            Assert.Equal({"备份数据保存成功!" & copy}, Messages(Sub() Host.Raise("Click_4dd78c5a")))
+        End Using
+        Assert.Equal(IO.File.ReadAllBytes(folder & "JXC.mdb"), IO.File.ReadAllBytes(copy))
     End Sub
 
 End Class

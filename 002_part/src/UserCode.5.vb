@@ -472,7 +472,7 @@ Partial Public Module UserCode
         objSaveFileDialog.Filter = "Access文件|*.mdb"
 
 
-        Dim strProjectFilePath As String = GlobalProperties.ProjectPath & "HY.mdb"
+        Dim strProjectFilePath As String = GlobalProperties.ProjectPath & "JXC.mdb"
 
         ' The default name is the date and time as yyyyMMdd-HHmmss, so backups made the same day
         ' differ down to the second.
