@@ -7,7 +7,7 @@ Imports Xunit
 Public Class SlipTests
 
     <Fact>
-    Public Sub UnshippedAndUnreceivedCountersReadTheirOwnFlags()
+    Public Sub CountersReadTheirOwnFlagsAndShowZero()
         Dim folder = OpenProject()
         AddRow("出库单信息", "出库单号", 1, "是否结账", False, "是否出库", True)
         AddRow("出库单信息", "出库单号", 2, "是否结账", False, "是否出库", False)
@@ -19,6 +19,16 @@ Public Class SlipTests
         Assert.Equal(1, form.Controls("订单未出库").Value)
         Assert.Equal(2, form.Controls("采购未结账").Value)
         Assert.Equal(1, form.Controls("采购未入库").Value)
+        ' The last unapproved damage report is deleted: the refresh and the next load show 0.
+        Dim loss = AddRow("商品报损", "是否审核", False)
+        Host.Raise("Click_a450acce")
+        Assert.Equal(1, form.Controls("报损未审核").Value)
+        loss.Delete()
+        loss.Save()
+        Host.Raise("Click_a450acce")
+        Assert.Equal(0, form.Controls("报损未审核").Value)
+        OpenProject("管理员", folder)
+        Assert.Equal(0, GlobalProperties.Forms("基础数据").Controls("报损未审核").Value)
     End Sub
 
     <Theory>

@@ -49,8 +49,10 @@ Partial Public Module UserCode
         Next
 
 
-        ' Each control is written only when a matching row is found. If no row matches, that
-        ' control keeps whatever value it already showed.
+        ' Each counter is first set to 0, then written with the running count of the matching rows.
+        For Each n As String In {"订单未审核", "订单未结账", "订单未出库", "采购未审核", "采购未结账", "采购未入库", "报损未审核", "报溢未审核", "拆分未审核", "调拨未审核", "整合未审核", "未盘点", "未调库"}
+            GlobalProperties.Forms("基础数据").Controls(n).Value = 0
+        Next
         Dim Q, W, EE, R, TT, Y, U, OO As Integer
 
         For Each c As Foxtable.DataRow In GlobalProperties.DataTables("出库单信息").DataRows

@@ -18,8 +18,11 @@ Partial Public Module UserCode
         Dim Checkout As Integer
         Dim Warehouse As Integer
 
-        ' Each loop counts rows whose flag is False and writes the running count to its dashboard
-        ' control.
+        ' Each counter is first set to 0; each loop then counts rows whose flag is False and writes
+        ' the running count to its dashboard control.
+        For Each n As String In {"订单未审核", "订单未结账", "订单未出库", "采购未审核", "采购未结账", "采购未入库", "报损未审核", "报溢未审核", "拆分未审核", "调拨未审核", "整合未审核", "未盘点", "未调库"}
+            Forms("基础数据").Controls(n).value = 0
+        Next
         For Each dr In DataTables("出库单信息").DataRows
             '未审核
             If dr("是否审核") = False Then
