@@ -60,4 +60,16 @@ Public Class SlipTests
         Assert.Equal(IO.File.ReadAllBytes(folder & "JXC.mdb"), IO.File.ReadAllBytes(copy))
     End Sub
 
+    <Fact>
+    Public Sub CustomerAddedFromNavigationSavesWithSalesman()
+        Dim folder = OpenProject()
+        Host.Raise("Click_6c0d396b")
+        Dim r = Tables("客户基本资料").Current
+        r("客户名称") = "C"
+        r("客户分类") = "K"
+        Assert.Empty(Messages(Sub() Host.Raise("Click_73d0eaad")))
+        OpenProject("管理员", folder)
+        Assert.Equal("管理员", DataTables("客户基本资料").DataRows.Single()("业务员"))
+    End Sub
+
 End Class

@@ -323,9 +323,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_73d0eaad(ByVal e As Foxtable.ControlEventArgs) '按钮 Click 
-        ' The salesperson is written to CurrentTable's row while the checks read 客户基本资料, so both
-        ' must be the same table.
-        Dim row As Foxtable.Row = CurrentTable.Current
+        Dim row As Foxtable.Row = Tables("客户基本资料").Current
         If Tables("客户基本资料").Current.IsNull("客户名称") = True Then
             MessageBox.Show("客户名称不能为空!")
             Exit Sub
