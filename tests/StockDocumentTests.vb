@@ -56,58 +56,74 @@ Public Class StockDocumentTests
     End Sub
 
     <Fact>
-    Public Sub DamageSavesApprovesAndTakesStock()
+    Public Sub DamagePicksSavesApprovesAndTakesStock()
         Dim folder = OpenProject()
-        Product("P1", "WH01", 10) : Product("P1", "WH02", 10)
+        Product("P1", "WH01", 10) : Product("P1", "WH02", 10) : Product("P2", "WH01", 5)
         Forms("商品报损").Open()
         Host.Raise("Click_ae27b397")
         Assert.NotNull(Tables("商品报损").Current("报损日期"))
         Header("报损管理", 6)
-        Host.Raise("Click_2ce4640a")
-        Assert.Equal(1, Tables("报损商品_Table1").Rows.Count)
-        AddRow("报损明细", "报损单号", 6, "货品编号", "P1", "数量", 4)
+        For Each code In {"P1", "P2"}
+            Host.Raise("Click_2ce4640a")
+            Assert.Equal(2, Tables("报损商品_Table1").Rows.Count)
+            Pick("报损商品_Table1", code)
+            Assert.False(Forms("报损商品").Opened)
+        Next
+        Dim lines = DataTables("报损明细").Select("报损单号 = 6")
+        Assert.Equal({"名P1:1", "名P2:1"}, lines.Select(Function(r) r("货品名称") & ":" & r("数量")))
+        lines(0)("数量") = 4
         AddRow("报损明细", "报损单号", 6, "货品编号", "X9", "数量", 1)
         Assert.Equal({"已保存!!"}, Messages(Sub() Host.Raise("Click_df037dd6")))
-        AssertEditShowsLines("报损管理", "Click_e378b902", "报损明细", 2)
+        AssertEditShowsLines("报损管理", "Click_e378b902", "报损明细", 3)
         Host.Raise("Click_a333a96a")
         OpenProject("管理员", folder)
-        Assert.Equal({6, 10}, {Stock("P1", "WH01"), Stock("P1", "WH02")})
+        Assert.Equal({6, 4, 10}, {Stock("P1", "WH01"), Stock("P2", "WH01"), Stock("P1", "WH02")})
         Assert.True(CBool(DataTables("商品报损").Find("报损单号 = 6")("是否审核")))
     End Sub
 
     <Fact>
-    Public Sub SplitPicksProductSavesApprovesAndMovesStock()
+    Public Sub SplitPicksProductAndLinesSavesApprovesAndMovesStock()
         Dim folder = OpenProject()
-        Product("A", "WH01", 5) : Product("A", "WH02", 5) : Product("B", "WH01", 0)
+        Product("A", "WH01", 5) : Product("A", "WH02", 5) : Product("B", "WH01", 0) : Product("C", "WH01", 0)
         Host.Raise("Click_8e6fc881")
         Assert.NotNull(Tables("商品拆分").Current("拆分日期"))
         Header("拆分管理", 3)
         Host.Raise("Click_6b904605")
-        Assert.Equal(2, Tables("被拆分商品_Table1").Rows.Count)
+        Assert.Equal(3, Tables("被拆分商品_Table1").Rows.Count)
         Pick("被拆分商品_Table1", "A")
         Dim doc = Tables("商品拆分").Current
         Assert.Equal({"A", "名A", "2.5"}, {doc("商品编号"), doc("商品名称"), doc("单价")}.Select(Function(v) CStr(v)))
         Assert.False(Forms("被拆分商品").Opened)
         doc("数量") = 2
-        Host.Raise("Click_24aa2f4c")
-        Assert.Equal(2, Tables("拆分商品_Table1").Rows.Count)
-        AddRow("拆分明细", "拆分单号", 3, "货品编号", "B", "数量", 12)
+        For Each code In {"B", "C"}
+            Host.Raise("Click_24aa2f4c")
+            Assert.Equal(3, Tables("拆分商品_Table1").Rows.Count)
+            Pick("拆分商品_Table1", code)
+            Assert.False(Forms("拆分商品").Opened)
+        Next
+        Dim lines = DataTables("拆分明细").Select("拆分单号 = 3")
+        Assert.Equal({"B:1", "C:1"}, lines.Select(Function(r) r("货品编号") & ":" & r("数量")))
+        lines(0)("数量") = 12
         Assert.Equal({"已保存!!"}, Messages(Sub() Host.Raise("Click_80465707")))
-        AssertEditShowsLines("拆分管理", "Click_b4052c35", "拆分明细", 1)
+        AssertEditShowsLines("拆分管理", "Click_b4052c35", "拆分明细", 2)
         Host.Raise("Click_723e4920")
         OpenProject("管理员", folder)
-        Assert.Equal({3, 12, 5}, {Stock("A", "WH01"), Stock("B", "WH01"), Stock("A", "WH02")})
+        Assert.Equal({3, 12, 1, 5}, {Stock("A", "WH01"), Stock("B", "WH01"), Stock("C", "WH01"), Stock("A", "WH02")})
         Assert.True(CBool(DataTables("商品拆分").Find("拆分单号 = 3")("是否审核")))
     End Sub
 
     <Fact>
-    Public Sub MergePicksPartsSavesApprovesAndMovesStock()
+    Public Sub MergePicksProductAndPartsSavesApprovesAndMovesStock()
         Dim folder = OpenProject()
         Product("K", "WH01", 0) : Product("P1", "WH01", 5) : Product("P2", "WH01", 5) : Product("P1", "WH02", 5)
         Host.Raise("Click_905fe24a")
         Assert.NotNull(Tables("商品整合").Current("整合日期"))
         Header("整合管理", 4)
-        Tables("商品整合").Current("商品编号") = "K"
+        Host.Raise("Click_10ce46cc")
+        Assert.Equal(3, Tables("被整合商品_Table1").Rows.Count)
+        Pick("被整合商品_Table1", "K")
+        Assert.Equal({"K", "名K"}, {Tables("商品整合").Current("商品编号"), Tables("商品整合").Current("商品名称")})
+        Assert.False(Forms("被整合商品").Opened)
         Tables("商品整合").Current("数量") = 1
         For Each code In {"P1", "P2"}
             Host.Raise("Click_954d1174")
