@@ -67,9 +67,11 @@ Public Class SlipTests
         Dim r = Tables("客户基本资料").Current
         r("客户名称") = "C"
         r("客户分类") = "K"
+        Forms("添加客户").Controls("ComboBox1").Value = "批发"
         Assert.Empty(Messages(Sub() Host.Raise("Click_73d0eaad")))
         OpenProject("管理员", folder)
-        Assert.Equal("管理员", DataTables("客户基本资料").DataRows.Single()("业务员"))
+        Dim saved = DataTables("客户基本资料").DataRows.Single()
+        Assert.Equal({"管理员", "批发", "1"}, {saved("业务员"), saved("客户类型"), CStr(saved("客户ID"))})
     End Sub
 
 End Class
