@@ -1,9 +1,9 @@
 ' The start: does the host's part and no more. It opens the project folder for the user named on
 ' the command line (data source, tables and LoadUserSetting through part 005), joins every part's
 ' handlers as the project file binds them, hands the project function net20sp1 to the host, then
-' opens the navigation form 基础数据, or runs the handler named on the command line on its form, and
-' prints what the user would see.
-' Usage: Start.exe [user [handler [form]]], run from the folder that holds project/.
+' opens the navigation form 基础数据, or the form named on the command line (as the host's form menu
+' does), or runs the handler named there on its form, and prints what the user would see.
+' Usage: Start.exe [user [form | handler [form]]], run from the folder that holds project/.
 Imports System.Linq
 Imports Foxtable
 
@@ -20,7 +20,9 @@ Public Module Start
     Public Function Main(args As String()) As Integer
         Dim project = IO.Path.GetFullPath("project") & IO.Path.DirectorySeparatorChar
         OpenProject(project, If(args.Length > 0, args(0), "管理员"))
-        If args.Length > 1 Then
+        If args.Length > 1 AndAlso GlobalProperties.Forms.Any(Function(f) f.Name = args(1)) Then
+            GlobalProperties.Forms(args(1)).Open()
+        ElseIf args.Length > 1 Then
             Host.Raise(args(1), If(args.Length > 2, args(2), Nothing))
         Else
             GlobalProperties.Forms("基础数据").Open()

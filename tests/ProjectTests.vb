@@ -23,4 +23,19 @@ Public Class ProjectTests
         Assert.Equal({"张"}, GlobalProperties.DataTables("员工信息").DataRows.Select(Function(r) CStr(r("姓名"))))
     End Sub
 
+    ' The start opens the form named on the command line for the user named there.
+    <Fact>
+    Public Sub StartOpensTheFormNamedOnTheCommandLine()
+        Dim folder = OpenProject(), shown As New IO.StringWriter, out = Console.Out
+        Environment.CurrentDirectory = IO.Path.GetDirectoryName(folder.TrimEnd(IO.Path.DirectorySeparatorChar))
+        Console.SetOut(shown)
+        Try
+            Assert.Equal(0, Start.Main({"仓管员", "商品分类"}))
+        Finally
+            Console.SetOut(out)
+        End Try
+        Assert.True(GlobalProperties.Forms("商品分类").Opened AndAlso GlobalProperties.User.Name = "仓管员")
+        Assert.Contains("[商品分类]", shown.ToString())
+    End Sub
+
 End Class

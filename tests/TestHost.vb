@@ -9,10 +9,10 @@ Imports Xunit
 
 Public Module TestHost
 
-    ' Copies project/ (without a database) to a new folder and opens it for the user.
+    ' Copies project/ (without a database) into a new folder and opens it for the user.
     Public Function OpenProject(Optional user As String = "管理员", Optional folder As String = Nothing) As String
         If folder Is Nothing Then
-            folder = IO.Path.Combine(IO.Path.GetTempPath(), "jxc-" & Guid.NewGuid().ToString("N")) & IO.Path.DirectorySeparatorChar
+            folder = IO.Path.Combine(IO.Path.GetTempPath(), "jxc-" & Guid.NewGuid().ToString("N"), "project") & IO.Path.DirectorySeparatorChar
             Dim source = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "project"))
             For Each f In IO.Directory.GetFiles(source, "*", IO.SearchOption.AllDirectories)
                 If f.EndsWith(".mdb") Then Continue For
