@@ -60,6 +60,7 @@ Public Class DocumentTests
         Assert.Equal({"已保存!!"}, Messages(Sub() Host.Raise("Click_5508aed7")))
         Host.Raise("Click_657fff2d")
         Host.Raise("Click_14e9fcc3")
+        Host.Raise("Click_14e9fcc3")
         Assert.Equal(14, Stock("P1", "WH01"))
         SaveAll()
         OpenProject("管理员", folder)
@@ -95,6 +96,7 @@ Public Class DocumentTests
         Assert.Equal({"已保存!!"}, Messages(Sub() Host.Raise("Click_c57621f6")))
         Host.Raise("Click_49e20616")
         Host.Raise("Click_456806bc")
+        Host.Raise("Click_456806bc")
         Assert.Equal(7, Stock("P1", "WH01"))
         SaveAll()
         OpenProject("管理员", folder)
@@ -114,7 +116,6 @@ Public Class DocumentTests
         Dim f = Forms("调拨明细"), head = Tables("商品调拨").Current
         Assert.Equal(Today, CDate(head("调拨日期")).Date)
         Assert.False(f.Controls("Button7").Enabled)
-        f.Controls("TextBox1").Value = 9
         f.Controls("ComboBox1").Value = "WH01"
         head("调入仓库") = "WH02"
         For Each code In {"P1", "P2"}
@@ -125,16 +126,17 @@ Public Class DocumentTests
             Assert.False(Forms("调拨商品").Opened)
         Next
         Dim lines = DataTables("调拨明细").DataRows
-        Assert.Equal("P1|P1名|红|L|个|2.5|1|9|2.5", Values(lines(0), "货品编号,货品名称,颜色,规格,单位,进价,数量,调拨单号,总金额"))
+        Assert.Equal("P1|P1名|红|L|个|2.5|1|1|2.5", Values(lines(0), "货品编号,货品名称,颜色,规格,单位,进价,数量,调拨单号,总金额"))
         lines(0)("数量") = 4
         lines(1)("数量") = 2
         Assert.Equal(10.0, lines(0)("总金额"))
-        f.Controls("TextBox4").Value = 15
+        Assert.Equal(15.0, f.Controls("TextBox4").Value)
         Assert.Equal({"已保存!!"}, Messages(Sub() Host.Raise("Click_d0d3b15e")))
         Host.Raise("Click_57a77b2b")
         Assert.False(f.Controls("Button7").Enabled)
+        Host.Raise("Click_57a77b2b")
         OpenProject("管理员", folder)
-        Assert.Equal("9|15|True", Values(DataTables("商品调拨").DataRows.Single(), "调拨单号,总金额,是否审核"))
+        Assert.Equal("1|15|True", Values(DataTables("商品调拨").DataRows.Single(), "调拨单号,总金额,是否审核"))
         Assert.Equal({6, 4, 8, 3}, {Stock("P1", "WH01"), Stock("P1", "WH02"), Stock("P2", "WH01"), Stock("P2", "WH02")})
         Dim created = DataTables("商品资料").Find("商品编号 = 'P1' And 仓库ID = 'WH02'")
         Assert.Equal("P1名|饮料|2.5", Values(created, "商品名称,商品类型,最新进价"))

@@ -175,12 +175,12 @@ Public Class FinanceTests
     <InlineData("Click_0313db2b", "添加账户", "银行账户信息", "")>
     <InlineData("Click_63da68b9", "银行现金管理", "银行账户信息", "")>
     <InlineData("Click_09d1d484", "添加存取款", "存取款信息", "日期")>
-    <InlineData("Click_be2cdfc4", "存取款管理", "存取款信息", "")>
+    <InlineData("Click_be2cdfc4", "添加存取款", "存取款信息", "日期")>
     <InlineData("Click_49e4e1dd", "添加转账", "转账信息", "操作日期")>
     <InlineData("Click_08c61a2e", "其他支出", "采购付款", "付款日期")>
-    <InlineData("Click_66ed2666", "支出管理", "采购付款", "")>
+    <InlineData("Click_66ed2666", "其他支出", "采购付款", "付款日期")>
     <InlineData("Click_04210bc7", "其他收入", "销售收款", "")>
-    <InlineData("Click_1e4dbfac", "收入管理", "销售收款", "")>
+    <InlineData("Click_1e4dbfac", "其他收入", "销售收款", "")>
     Public Sub AddButtonStartsARowOnItsForm(handler As String, form As String, table As String, stamped As String)
         OpenProject()
         Assert.Empty(Click(handler))
@@ -309,18 +309,18 @@ Public Class FinanceTests
     ' The list forms close other forms on their table and clear its filter (and the payment
     ' subtotals); the summary buttons open their form on their main table.
     <Theory>
-    <InlineData("采购付款信息", "支出管理", "采购付款", "付款金额", True)>
-    <InlineData("支出统计", "支出管理", "采购付款", "付款金额", True)>
-    <InlineData("存取汇总表", "存取款管理", "存取款信息", "金额", False)>
-    <InlineData("存取款汇总", "存取款管理", "存取款信息", "金额", False)>
+    <InlineData("采购付款信息", "其他支出", "采购付款", "付款金额", True)>
+    <InlineData("支出统计", "其他支出", "采购付款", "付款金额", True)>
+    <InlineData("存取汇总表", "添加存取款", "存取款信息", "金额", False)>
+    <InlineData("存取款汇总", "添加存取款", "存取款信息", "金额", False)>
     Public Sub ListFormClearsFilterAndOtherForms(form As String, other As String, table As String, col As String, clearsSubtotals As Boolean)
         OpenProject()
         AddRow(table, col, 10.0)
+        Forms(other).Open()
         Dim t = Tables(table)
         t.SubtotalGroups.Add(New SubtotalGroup With {.GroupOn = "*", .TotalOn = col})
         t.Subtotal()
         t.Filter = "False"
-        Forms(other).Open()
         Assert.Empty(Messages(Sub() Forms(form).Open()))
         Assert.False(Forms(other).Opened)
         Assert.Equal(1, t.Rows.Count)

@@ -234,17 +234,21 @@ Public Class MasterDataTests
         Next
     End Sub
 
+    ' The add form's drop-down shows the saved category tree; a double-clicked node fills the column
+    ' and closes the drop-down.
     <Theory>
-    <InlineData("NodeMouseDoubleClick_a3463b5b", "添加客户", "客户分类")>
-    <InlineData("NodeMouseDoubleClick_aefef250", "添加商品", "商品类型")>
-    Public Sub TreeDropDownPicksCategoryIntoRow(handler As String, form As String, column As String)
+    <InlineData("客户信息", "Click_d78d7b0b", "Click_6c0d396b", "添加客户", "NodeMouseDoubleClick_a3463b5b", "客户分类")>
+    <InlineData("商品分类", "Click_4adbb441", "Click_923535ee", "添加商品", "NodeMouseDoubleClick_aefef250", "商品类型")>
+    Public Sub TreeDropDownPicksCategoryIntoRow(editor As String, save As String, opener As String, form As String, handler As String, column As String)
         OpenProject()
-        Dim f = Forms(form)
-        Tables(f.TableName).AddNew()
-        f.DropDownBox.DroppedDown = True
-        Host.Raise(handler, form, node:=New WinForm.TreeView().Nodes.Add("全部").Nodes.Add("VIP"))
-        Assert.Equal("VIP", Tables(f.TableName).Current(column))
-        Assert.False(f.DropDownBox.DroppedDown)
+        MakeTree(editor)
+        Host.Raise(save)
+        Host.Raise(opener)
+        Dim box As WinForm.DropDownBox = Forms(form).Controls("DropDownBox1")
+        Host.DropDown(form, box.Name)
+        Host.Raise(handler, node:=Tree(box.DropForm).Nodes("A").Nodes("A2"))
+        Assert.Equal({"A2", "A2"}, {Tables(Forms(form).TableName).Current(column), box.Text})
+        Assert.False(box.DroppedDown OrElse Forms(box.DropForm).Opened)
     End Sub
 
     <Theory>
@@ -278,7 +282,7 @@ Public Class MasterDataTests
     Public Sub TreeButtonsEditTheCategoryTree(handlers As String, selected As String, shape As String, editing As Boolean)
         For Each handler In handlers.Split(","c)
             OpenProject()
-            Dim tv = MakeTree("商品分类")
+            Dim tv = MakeTree(FormOf(handler).Name)
             tv.SelectedNode = tv.AllNodes.FirstOrDefault(Function(n) n.FullPath = selected)
             Host.Raise(handler)
             Assert.Equal(shape, MasterDataTests.Shape(tv.Nodes))
@@ -289,7 +293,7 @@ Public Class MasterDataTests
 
     <Theory>
     <InlineData("Product.foxtr", "商品分类,商品资料,窗口1,出入库商品,出库商品,被拆分商品,拆分商品,整合商品,被整合商品,调拨商品,报溢商品,报损商品")>
-    <InlineData("Product1.foxtr", "客户信息,客户窗口1,客户选择")>
+    <InlineData("Product1.foxtr", "客户信息,客户窗口1,客户选择,客户分类")>
     Public Sub TreeSavedToFileLoadsOnFormLoad(file As String, loadForms As String)
         Dim folder = OpenProject()
         Dim form = If(file = "Product.foxtr", "商品分类", "客户信息")
@@ -387,18 +391,22 @@ Public Class MasterDataTests
     Public Sub FollowUpWindowShowsCurrentCustomersRecords()
         OpenProject()
         For id = 1 To 2
-            AddRow("客户基本资料", "客户ID", id, "客户名称", "C" & id)
+            AddRow("客户基本资料", "客户名称", "C" & id)
             AddRow("跟单记录", "客户ID", id, "跟单结果", "R" & id)
             AddRow("相关联系人", "客户ID", id, "联系人", "L" & id)
-            AddRow("出库单信息", "客户ID", id, "出库单号", id)
+            AddRow("出库单信息", "客户ID", id)
         Next
         Host.Raise("Click_91ce2f78")
+        Assert.Equal({"R1"}, Tables("跟单记录").Rows.Select(Function(r) CStr(r("跟单结果"))))
+        Assert.Equal({"L1"}, Tables("相关联系人").Rows.Select(Function(r) CStr(r("联系人"))))
+        Assert.Equal({1}, Tables("客户跟进_Table4").Rows.Select(Function(r) CInt(r("客户ID"))))
+        ' A contact added for the customer picked in the window's grid gets that customer's ID.
         Tables("客户跟进_Table1").Position = 1
         Assert.Equal("C2", Forms("客户跟进").Controls("TextBox1").Value)
-        Host.Raise("AfterLoad_5509212a", "客户跟进")
-        Assert.Equal({"R2"}, Tables("跟单记录").Rows.Select(Function(r) CStr(r("跟单结果"))))
-        Assert.Equal({"L2"}, Tables("相关联系人").Rows.Select(Function(r) CStr(r("联系人"))))
-        Assert.Equal({2}, Tables("客户跟进_Table4").Rows.Select(Function(r) CInt(r("出库单号"))))
+        Host.Raise("Click_a3afd1dd")
+        Tables("相关联系人").Current("联系人") = "L3"
+        Host.Raise("Click_57645e37")
+        Assert.Equal(2, DataTables("相关联系人").Find("联系人 = 'L3'")("客户ID"))
     End Sub
 
     <Fact>

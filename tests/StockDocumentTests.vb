@@ -24,12 +24,15 @@ Public Class StockDocumentTests
         Host.DoubleClick(grid)
     End Sub
 
-    ' Reopens the manage form through the list's edit button: it shows the current document's lines.
-    Private Shared Sub AssertEditShowsLines(form As String, editHandler As String, detail As String, count As Integer)
+    ' Reopens the manage form through the list's edit button: it shows the current document's lines,
+    ' and approval waits for the next save.
+    Private Shared Sub AssertEditShowsLines(form As String, editHandler As String, detail As String, count As Integer, save As String)
         Forms(form).Close()
         Host.Raise(editHandler)
         Assert.True(Forms(form).Opened)
         Assert.Equal(count, Tables(detail).Rows.Count)
+        Assert.False(Forms(form).Controls("Button7").Enabled)
+        Assert.Equal({"已保存!!"}, Messages(Sub() Host.Raise(save)))
     End Sub
 
     <Fact>
@@ -48,7 +51,9 @@ Public Class StockDocumentTests
         line("数量") = 3
         AddRow("报溢明细", "报溢单号", 5, "货品编号", "X9", "数量", 1)
         Assert.Equal({"已保存!!"}, Messages(Sub() Host.Raise("Click_d30adb7f")))
-        AssertEditShowsLines("报溢管理", "Click_a9d123da", "报溢明细", 2)
+        AssertEditShowsLines("报溢管理", "Click_a9d123da", "报溢明细", 2, "Click_d30adb7f")
+        ' Approved, its button is disabled: a second click moves no more stock.
+        Host.Raise("Click_570a5993")
         Host.Raise("Click_570a5993")
         OpenProject("管理员", folder)
         Assert.Equal({13, 10}, {Stock("P1", "WH01"), Stock("P1", "WH02")})
@@ -74,7 +79,7 @@ Public Class StockDocumentTests
         lines(0)("数量") = 4
         AddRow("报损明细", "报损单号", 6, "货品编号", "X9", "数量", 1)
         Assert.Equal({"已保存!!"}, Messages(Sub() Host.Raise("Click_df037dd6")))
-        AssertEditShowsLines("报损管理", "Click_e378b902", "报损明细", 3)
+        AssertEditShowsLines("报损管理", "Click_e378b902", "报损明细", 3, "Click_df037dd6")
         Host.Raise("Click_a333a96a")
         OpenProject("管理员", folder)
         Assert.Equal({6, 4, 10}, {Stock("P1", "WH01"), Stock("P2", "WH01"), Stock("P1", "WH02")})
@@ -85,7 +90,8 @@ Public Class StockDocumentTests
     Public Sub SplitPicksProductAndLinesSavesApprovesAndMovesStock()
         Dim folder = OpenProject()
         Product("A", "WH01", 5) : Product("A", "WH02", 5) : Product("B", "WH01", 0) : Product("C", "WH01", 0)
-        Host.Raise("Click_8e6fc881")
+        Forms("商品拆分").Open()
+        Host.Raise("Click_0ff79fa7")
         Assert.NotNull(Tables("商品拆分").Current("拆分日期"))
         Header("拆分管理", 3)
         Host.Raise("Click_6b904605")
@@ -105,7 +111,7 @@ Public Class StockDocumentTests
         Assert.Equal({"B:1", "C:1"}, lines.Select(Function(r) r("货品编号") & ":" & r("数量")))
         lines(0)("数量") = 12
         Assert.Equal({"已保存!!"}, Messages(Sub() Host.Raise("Click_80465707")))
-        AssertEditShowsLines("拆分管理", "Click_b4052c35", "拆分明细", 2)
+        AssertEditShowsLines("拆分管理", "Click_b4052c35", "拆分明细", 2, "Click_80465707")
         Host.Raise("Click_723e4920")
         OpenProject("管理员", folder)
         Assert.Equal({3, 12, 1, 5}, {Stock("A", "WH01"), Stock("B", "WH01"), Stock("C", "WH01"), Stock("A", "WH02")})
@@ -132,7 +138,7 @@ Public Class StockDocumentTests
         Next
         Assert.Equal({"1", "1"}, DataTables("整合明细").Select("整合单号 = 4").Select(Function(r) CStr(r("数量"))))
         Assert.Equal({"已保存!!"}, Messages(Sub() Host.Raise("Click_c093cbab")))
-        AssertEditShowsLines("整合管理", "Click_a35f94e8", "整合明细", 2)
+        AssertEditShowsLines("整合管理", "Click_a35f94e8", "整合明细", 2, "Click_c093cbab")
         Host.Raise("Click_5b3222a6")
         OpenProject("管理员", folder)
         Assert.Equal({1, 4, 4, 5}, {Stock("K", "WH01"), Stock("P1", "WH01"), Stock("P2", "WH01"), Stock("P1", "WH02")})
@@ -151,7 +157,7 @@ Public Class StockDocumentTests
         Assert.Equal({"P1:50:50", "P2:20:20"}, lines.Select(Function(r) r("货品编号") & ":" & r("数量") & ":" & r("盘点数")))
         lines(0)("盘点数") = 47
         Assert.Equal({"已保存!!"}, Messages(Sub() Host.Raise("Click_1c1aa10f")))
-        AssertEditShowsLines("盘点管理", "Click_6464697c", "盘点明细", 2)
+        AssertEditShowsLines("盘点管理", "Click_6464697c", "盘点明细", 2, "Click_1c1aa10f")
         Host.Raise("Click_5dc5b45e")
         Host.Raise("Click_db46f067")
         OpenProject("管理员", folder)
@@ -178,14 +184,14 @@ Public Class StockDocumentTests
     <InlineData("Click_e62fd16c", "报溢管理", "商品报溢", "报溢", "报溢明细")>
     <InlineData("Click_ec272807", "报损管理", "商品报损", "报损", "报损明细")>
     <InlineData("Click_9f54e239", "整合管理", "商品整合", "整合", "整合明细")>
-    <InlineData("Click_0370f1c6", "添加商品拆分", "商品拆分", "拆分", "拆分明细")>
+    <InlineData("Click_0370f1c6", "拆分管理", "商品拆分", "拆分", "拆分明细")>
     <InlineData("Click_84d8c2e6", "盘点管理", "库存盘点", "盘点", "盘点明细")>
     Public Sub NewDocumentIsDatedShowsNoOtherLinesAndSetsButtons(handler As String, form As String, table As String, kind As String, detail As String)
         OpenProject()
         AddRow(table, kind & "单号", 1)
         AddRow(detail, kind & "单号", 1)
         Forms(form).Controls("Button4").Enabled = False
-        Host.Raise(handler)
+        Host.Raise(handler, form)
         Assert.Equal(2, Tables(table).Rows.Count)
         Assert.Equal(DataRowState.Added, Tables(table).Current.DataRow.RowState)
         Assert.True(Now.Subtract(CDate(Tables(table).Current(kind & "日期"))).TotalMinutes < 1)

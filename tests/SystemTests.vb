@@ -73,6 +73,9 @@ Public Class SystemTests
         Assert.Equal("仓管员", Users(row))
         Host.Raise("Click_de1673eb")
         Assert.False(form.Opened)
+        ' Opened again, the form starts from its design: each user once.
+        Host.Raise("Click_73249eaa")
+        Assert.Equal(2, CType(form.Controls("TreeView2"), WinForm.TreeView).AllNodes.Count)
         OpenProject("管理员", folder)
         Assert.Equal("仓管员", Users(GlobalProperties.DataTables("授权").Find("模块 = '入库管理' And 子模块 Is Null")))
         ' Unticking every user clears 用户.
@@ -281,10 +284,10 @@ Public Class SystemTests
     <InlineData("5c464852", "报溢管理", Nothing, "商品报溢")>
     <InlineData("bf61c9e0", "调拨明细", Nothing, "商品调拨")>
     <InlineData("3565c288", "盘点管理", Nothing, "库存盘点")>
-    <InlineData("be2cdfc4", "存取款管理", Nothing, "存取款信息")>
+    <InlineData("be2cdfc4", "添加存取款", Nothing, "存取款信息")>
     <InlineData("63da68b9", "银行现金管理", Nothing, "银行账户信息")>
-    <InlineData("66ed2666", "支出管理", Nothing, "采购付款")>
-    <InlineData("1e4dbfac", "收入管理", Nothing, "销售收款")>
+    <InlineData("66ed2666", "其他支出", Nothing, "采购付款")>
+    <InlineData("1e4dbfac", "其他收入", Nothing, "销售收款")>
     <InlineData("00a47e6a", "出库单信息", "出库单信息", Nothing, "是否审核")>
     <InlineData("92a71a4d", "出库单信息", "出库单信息", Nothing, "是否结账")>
     <InlineData("7128946e", "入库单信息", "入库单信息", Nothing, "是否审核")>
@@ -318,37 +321,38 @@ Public Class SystemTests
 
     ' J5: a form that loads closes the other open forms on its table and keeps the rest.
     <Theory>
-    <InlineData("AfterLoad_55fcf4c2")>
-    <InlineData("AfterLoad_8bc02643")>
-    <InlineData("AfterLoad_bb121fac")>
-    <InlineData("AfterLoad_c3ca4216")>
-    <InlineData("AfterLoad_ccbdc781")>
-    Public Sub LoadedFormClosesOthersOnItsTable(handler As String)
+    <InlineData("收入统计", "其他收入")>
+    <InlineData("入库管理", "入库单统计")>
+    <InlineData("出库单统计", "出库单查询")>
+    <InlineData("出库管理", "出库单查询")>
+    <InlineData("转账汇总", "添加转账")>
+    Public Sub LoadedFormClosesOthersOnItsTable(form As String, other As String)
         OpenProject()
-        GlobalProperties.Forms("员工管理").Open()
+        AddRow("转账信息", "金额", 1.0)
+        GlobalProperties.Forms(other).Open()
         GlobalProperties.Forms("仓库设置").Open()
-        GlobalProperties.Forms("添加员工").Open()
-        Host.Raise(handler, "添加员工")
-        Assert.False(GlobalProperties.Forms("员工管理").Opened)
-        Assert.True(GlobalProperties.Forms("添加员工").Opened AndAlso GlobalProperties.Forms("仓库设置").Opened AndAlso GlobalProperties.Forms("基础数据").Opened)
+        GlobalProperties.Forms(form).Open()
+        Assert.False(GlobalProperties.Forms(other).Opened)
+        Assert.True(GlobalProperties.Forms(form).Opened AndAlso GlobalProperties.Forms("仓库设置").Opened AndAlso GlobalProperties.Forms("基础数据").Opened)
     End Sub
 
-    ' J5: clicking a button of these forms gives the focus back to the main table; other clicks not.
+    ' J5: a click on a button of these forms runs the button's Click, then the form's Click, which
+    ' gives the focus back to the main table; a click on the form itself does not.
     <Theory>
-    <InlineData("Click_0fd15f51", "入库单统计", "Button_Click_666b5af4")>
-    <InlineData("Click_dfd4786f", "存取汇总表", "Button6")>
-    <InlineData("Click_9192eca0", "存取款汇总", "Button_Click_bce4566b")>
-    <InlineData("Click_9d1bc1d9", "采购付款信息", "Button6")>
-    <InlineData("Click_528169f1", "支出统计", "Button_Click_7dee85b2")>
-    <InlineData("Click_2cc3e225", "商品汇总", "Button6")>
-    <InlineData("Click_c3ca4216", "添加员工", "Button_Click_31a319cd")>
-    Public Sub ButtonClickFocusesMainTable(handler As String, form As String, button As String)
+    <InlineData("Click_0fd15f51", "Click_a10a1e6c")>
+    <InlineData("Click_dfd4786f", "Click_12da031d")>
+    <InlineData("Click_9192eca0", "Click_f3800738")>
+    <InlineData("Click_9d1bc1d9", "Click_6df27c0d")>
+    <InlineData("Click_528169f1", "Click_bfbd2590")>
+    <InlineData("Click_2cc3e225", "Click_8a4144c9")>
+    <InlineData("Click_c3ca4216", "Click_94d65e33")>
+    Public Sub ButtonClickFocusesMainTable(handler As String, button As String)
         OpenProject()
         GlobalProperties.MainTable = GlobalProperties.Tables("商品资料")
         Host.CurrentTable = GlobalProperties.Tables("仓库信息")
-        Host.Raise(handler, form)
+        Host.Raise(handler)
         Assert.Same(GlobalProperties.Tables("仓库信息"), GlobalProperties.CurrentTable)
-        Host.Raise(handler, form, button)
+        Host.Raise(button)
         Assert.Same(GlobalProperties.Tables("商品资料"), GlobalProperties.CurrentTable)
     End Sub
 

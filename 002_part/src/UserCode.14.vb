@@ -282,7 +282,7 @@ Partial Public Module UserCode
 
     Public Sub Click_be2cdfc4(ByVal e As Foxtable.ControlEventArgs)
         Tables("存取款信息").AddNew()
-        Forms("存取款管理").Open()
+        Forms("添加存取款").Open()
     End Sub
 
     ''' <summary>

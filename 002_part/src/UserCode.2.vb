@@ -362,7 +362,7 @@ Partial Public Module UserCode
 
     Public Sub Click_1e4dbfac(ByVal e As Foxtable.ControlEventArgs)
         Tables("销售收款").AddNew()
-        Forms("收入管理").Open()
+        Forms("其他收入").Open()
 
     End Sub
 

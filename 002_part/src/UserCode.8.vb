@@ -315,7 +315,7 @@ Partial Public Module UserCode
   
         '请在此处输入事件代码
         Tables("采购付款").AddNew
-         Forms("支出管理").Open
+         Forms("其他支出").Open
     End Sub
 
     Public Sub Click_66f05dfe(ByVal e As Foxtable.ControlEventArgs)

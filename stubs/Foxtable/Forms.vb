@@ -18,11 +18,14 @@ Namespace Foxtable.WinForm
         Public ReadOnly Property Name As String
         Public ReadOnly Property TableName As String
         Public ReadOnly Property Controls As New ControlCollection
-        Public ReadOnly Property DropDownBox As New DropDownBox
+        ' The box that dropped this form down (a drop-down form's host box).
+        Public Property DropDownBox As New DropDownBox
         Public ReadOnly Handlers As New Dictionary(Of String, String)
         Public Property Opened As Boolean
         ' The table named by OpenTo.
         Public Property OpenedTo As String
+        ' The form's design in the project file.
+        Friend Layout As Xml.Linq.XElement
 
         Public Sub New(name As String, tableName As String)
             Me.Name = name
@@ -44,6 +47,9 @@ Namespace Foxtable.WinForm
             If Not Opened Then Return
             If Host.RaiseForm(Me, "BeforeClose") Then Return
             Opened = False
+            ' A closed form is gone: opened again, it starts from its design.
+            Host.BuildControls(Me)
+            DropDownBox = New DropDownBox
         End Sub
     End Class
 
@@ -59,6 +65,9 @@ Namespace Foxtable.WinForm
         End Property
         Public Sub Add(c As Control)
             Items.Add(c)
+        End Sub
+        Friend Sub Clear()
+            Items.Clear()
         End Sub
         Public Function Contains(name As String) As Boolean
             Return Items.Any(Function(x) x.Name = name)
@@ -162,11 +171,22 @@ Namespace Foxtable.WinForm
         Public Property BorderStyle As System.Windows.Forms.BorderStyle
     End Class
 
+    ' A box whose drop-down shows the form named by DropForm.
     Public Class DropDownBox
         Inherits Control
+        Public Property DropForm As String
         Public Property DroppedDown As Boolean
+
+        Friend Sub ShowDropdown()
+            DroppedDown = True
+            Dim drop = GlobalProperties.Forms(DropForm)
+            drop.DropDownBox = Me
+            drop.Open()
+        End Sub
+
         Public Sub CloseDropdown()
             DroppedDown = False
+            If DropForm IsNot Nothing Then GlobalProperties.Forms(DropForm).Close()
         End Sub
     End Class
 

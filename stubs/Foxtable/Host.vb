@@ -54,31 +54,11 @@ Namespace Foxtable
                 TableList(t.@Name).CurrentChangedHandler = t.@CurrentChanged
             Next
             For Each f In project.Element("Forms").Elements("Form")
-                Dim form As New WinForm.Form(f.@Name, f.@Table)
+                Dim form As New WinForm.Form(f.@Name, f.@Table) With {.Layout = f}
                 For Each a In f.Attributes().Where(Function(x) x.Name.LocalName <> "Name" AndAlso x.Name.LocalName <> "Table" AndAlso x.Name.LocalName <> "AutoOpen")
                     form.Handlers(a.Name.LocalName) = a.Value
                 Next
-                For Each c In f.Elements("Control")
-                    Dim type = If(c.@Type = "Table", GetType(WinForm.Grid), GetType(WinForm.Form).Assembly.GetType("Foxtable.WinForm." & c.@Type, True))
-                    Dim control = CType(Activator.CreateInstance(type), WinForm.Control)
-                    control.Name = c.@Name
-                    control.Form = form
-                    For Each a In c.Attributes().Where(Function(x) x.Name.LocalName <> "Name" AndAlso x.Name.LocalName <> "Type" AndAlso x.Name.LocalName <> "Table")
-                        If a.Name.LocalName = "BindingField" Then
-                            control.BindingField = a.Value
-                        ElseIf a.Name.LocalName = "SummaryField" Then
-                            control.SummaryField = a.Value
-                        Else
-                            control.Handlers(a.Name.LocalName) = a.Value
-                        End If
-                    Next
-                    If TypeOf control Is WinForm.Grid Then
-                        Dim grid As New Table(form.Name & "_" & control.Name, DataTableList(c.@Table))
-                        grid.DoubleClickHandler = c.@DoubleClick
-                        TableList(grid.Name) = grid
-                    End If
-                    form.Controls.Add(control)
-                Next
+                BuildControls(form)
                 FormList.Add(form)
             Next
             Dim ribbon = project.Element("Ribbon")
@@ -95,6 +75,34 @@ Namespace Foxtable
                 GlobalProperties.Forms(f.@Name).Open()
             Next
             InvokeProjectEvent("LoadUserSetting")
+        End Sub
+
+        ' Builds a form's controls as the layout designs them (again when the form closes).
+        Friend Shared Sub BuildControls(form As WinForm.Form)
+            form.Controls.Clear()
+            For Each c In form.Layout.Elements("Control")
+                Dim type = If(c.@Type = "Table", GetType(WinForm.Grid), GetType(WinForm.Form).Assembly.GetType("Foxtable.WinForm." & c.@Type, True))
+                Dim control = CType(Activator.CreateInstance(type), WinForm.Control)
+                control.Name = c.@Name
+                control.Form = form
+                For Each a In c.Attributes().Where(Function(x) x.Name.LocalName <> "Name" AndAlso x.Name.LocalName <> "Type" AndAlso x.Name.LocalName <> "Table")
+                    If a.Name.LocalName = "BindingField" Then
+                        control.BindingField = a.Value
+                    ElseIf a.Name.LocalName = "SummaryField" Then
+                        control.SummaryField = a.Value
+                    ElseIf a.Name.LocalName = "DropForm" Then
+                        CType(control, WinForm.DropDownBox).DropForm = a.Value
+                    Else
+                        control.Handlers(a.Name.LocalName) = a.Value
+                    End If
+                Next
+                If TypeOf control Is WinForm.Grid Then
+                    Dim grid As New Table(form.Name & "_" & control.Name, DataTableList(c.@Table))
+                    grid.DoubleClickHandler = c.@DoubleClick
+                    TableList(grid.Name) = grid
+                End If
+                form.Controls.Add(control)
+            Next
         End Sub
 
         Public Shared Sub Close()
@@ -154,6 +162,8 @@ Namespace Foxtable
                 DataTableList(name) = table
                 TableList(name) = New Table(name, table)
             Next
+            ' The host always shows a main table: the first one, until code sets another.
+            GlobalProperties.MainTable = TableList(names(0))
         End Sub
 
         ' The next number of an AutoNumber column: the highest saved or loaded, plus one.
@@ -203,26 +213,30 @@ Namespace Foxtable
             Return e.Cancel
         End Function
 
-        Friend Shared Sub RaiseControl(control As WinForm.Control, eventName As String)
-            Dim handler As String = Nothing
-            If control.Handlers.TryGetValue(eventName, handler) Then Invoke(handler, New ControlEventArgs(control.Form, control))
+        ' A control's event, as the user raises it: a disabled control does nothing, and after a
+        ' control's Click the host raises its form's Click with that control as the sender.
+        Friend Shared Sub RaiseControl(control As WinForm.Control, eventName As String, Optional e As Object = Nothing)
+            If Not control.Enabled Then Return
+            Dim form = control.Form, handler As String = Nothing
+            If control.Handlers.TryGetValue(eventName, handler) Then Invoke(handler, If(e, New ControlEventArgs(form, control)))
+            If eventName = "Click" AndAlso form.Handlers.TryGetValue("Click", handler) Then Invoke(handler, New ControlEventArgs(form, control))
         End Sub
 
         ' Raises a part 002 handler as the user's action does: on the form and control that the
-        ' project file binds it to, or on the form and control named here. A tree handler gets the node.
-        Public Shared Sub Raise(handler As String, Optional formName As String = Nothing, Optional controlName As String = Nothing, Optional node As WinForm.TreeNode = Nothing, Optional newText As String = Nothing)
+        ' project file binds it to (on the form named here, where several forms bind it). A tree
+        ' handler gets the node.
+        Public Shared Sub Raise(handler As String, Optional formName As String = Nothing, Optional node As WinForm.TreeNode = Nothing, Optional newText As String = Nothing)
             Dim form As WinForm.Form = Nothing, sender As WinForm.Control = Nothing
             For Each f In FormList
                 If formName IsNot Nothing AndAlso f.Name <> formName Then Continue For
                 If f.Handlers.ContainsValue(handler) Then form = f
                 For Each c In f.Controls
-                    If c.Handlers.ContainsValue(handler) OrElse (formName IsNot Nothing AndAlso c.Name = controlName) Then
+                    If c.Handlers.ContainsValue(handler) Then
                         form = f
                         sender = c
                     End If
                 Next
             Next
-            If form Is Nothing AndAlso formName IsNot Nothing Then form = GlobalProperties.Forms(formName)
             If form Is Nothing Then Throw New ArgumentException("No form binds " & handler)
             Dim e As Object
             If handler.StartsWith("AfterLoad") OrElse handler.StartsWith("BeforeClose") Then
@@ -234,7 +248,16 @@ Namespace Foxtable
             Else
                 e = New ControlEventArgs(form, sender)
             End If
-            Invoke(handler, e)
+            If sender Is Nothing Then
+                Invoke(handler, e)
+            Else
+                RaiseControl(sender, sender.Handlers.First(Function(h) h.Value = handler).Key, e)
+            End If
+        End Sub
+
+        ' The user drops a drop-down box of a form down.
+        Public Shared Sub DropDown(formName As String, boxName As String)
+            CType(GlobalProperties.Forms(formName).Controls(boxName), WinForm.DropDownBox).ShowDropdown()
         End Sub
 
         ' The user double-clicks a grid.
