@@ -90,7 +90,8 @@ CREATE TABLE [授权] (
 );
 
 -- The 授权 modules (the section pictures of 基础数据) and sub-modules (its navigation buttons),
--- open to everyone until the permission editor names users.
+-- open to everyone until the permission editor names users. They ship with 可见 True, so that a
+-- user or group named on a row is refused it (a module disabled, a sub-module hidden).
 INSERT INTO [授权] ([模块], [子模块]) VALUES
     ('系统提醒', NULL),
     ('系统提醒', 'Button_Click_a450acce'),
@@ -183,6 +184,7 @@ INSERT INTO [授权] ([模块], [子模块]) VALUES
     ('系统管理', 'Button_Click_bdf17f66'),
     ('系统管理', 'Button_Click_3b42bfb0'),
     ('系统管理', 'Button_Click_4dd78c5a');
+UPDATE [授权] SET [可见] = 1;
 
 -- ===================== Inbound orders =====================
 

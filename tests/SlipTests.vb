@@ -2,8 +2,9 @@ Imports System.Linq
 Imports Foxtable
 Imports Xunit
 
-' The slips of issues 10 and 16: the dashboard counters of 基础数据, the row-count guards on empty
-' tables, the backup's file and the customer added from the navigation form.
+' The slips of issues 10, 16 and 19: the dashboard counters of 基础数据, the row-count guards on empty
+' tables, the backup's file, the customer added from the navigation form, the document forms'
+' buttons, the order total box and the shipped 授权 rows.
 Public Class SlipTests
 
     <Fact>
@@ -72,6 +73,57 @@ Public Class SlipTests
         OpenProject("管理员", folder)
         Dim saved = DataTables("客户基本资料").DataRows.Single()
         Assert.Equal({"管理员", "批发", "1"}, {saved("业务员"), saved("客户类型"), CStr(saved("客户ID"))})
+    End Sub
+
+    ' 拆分管理's Button5 saves the split; 盘点管理's Button8, enabled by its save, starts the next stocktake.
+    <Fact>
+    Public Sub DocumentFormButtonsSaveAndStartNew()
+        OpenProject()
+        Host.Raise("Click_8e6fc881")
+        AddRow("拆分明细", "拆分单号", 1, "货品编号", "B", "数量", 1)
+        Dim c = Forms("拆分管理").Controls
+        Assert.Equal({"已保存!!"}, Messages(Sub() c("Button5").PerformClick()))
+        Assert.False(c("Button5").Enabled)
+        Host.Raise("Click_3565c288")
+        AddRow("盘点明细", "盘点单号", 1, "货品编号", "B")
+        c = Forms("盘点管理").Controls
+        Assert.Equal({"已保存!!"}, Messages(Sub() c("Button5").PerformClick()))
+        c("Button8").PerformClick()
+        Assert.Equal(2, Tables("库存盘点").Current("盘点单号"))
+    End Sub
+
+    ' An unapproved order opened again from its list and saved unchanged keeps its total.
+    <Theory>
+    <InlineData("Click_ef01cc11", "Click_5508aed7", "入库单信息", "入库单号", "实付总金额", "入库单明细", "采购单ID")>
+    <InlineData("Click_5477edb3", "Click_c57621f6", "出库单信息", "出库单号", "实收总金额", "出库单明细", "出库单号")>
+    Public Sub OrderSavedUnchangedKeepsItsTotal(edit As String, save As String, table As String, num As String, total As String, lines As String, lineNum As String)
+        Dim folder = OpenProject()
+        AddRow(table, num, 1, total, 2.5, "欠款金额", 2.5)
+        AddRow(lines, lineNum, 1, "总金额", 2.5)
+        OpenProject("管理员", folder)
+        Host.Raise(edit)
+        Assert.Equal({"已保存!!"}, Messages(Sub() Host.Raise(save)))
+        OpenProject("管理员", folder)
+        Dim saved = DataTables(table).DataRows.Single()
+        Assert.Equal("2.5|2.5", saved(total) & "|" & saved("欠款金额"))
+    End Sub
+
+    ' A user ticked on a shipped 授权 row in the permission editor loses that control after reopening.
+    <Fact>
+    Public Sub PermissionTickTakesEffectAfterReopening()
+        Dim folder = OpenProject()
+        Host.Raise("Click_73249eaa")
+        Dim form = Forms("授权")
+        Dim tv1 As WinForm.TreeView = form.Controls("TreeView1"), tv2 As WinForm.TreeView = form.Controls("TreeView2")
+        tv1.SelectedNode = tv1.Nodes("基础数据").Nodes("仓库设置")
+        Host.Raise("AfterSelectNode_ef18c5d1", node:=tv1.SelectedNode)
+        tv2.Focused = True
+        tv2.Nodes("仓管员").Nodes("仓管员").Checked = True
+        Host.Raise("AfterCheckNode_1d2c75eb", node:=tv2.Nodes("仓管员").Nodes("仓管员"))
+        Host.Raise("Click_de1673eb")
+        OpenProject("仓管员", folder)
+        Assert.False(Forms("基础数据").Controls("仓库设置").Visible)
+        Assert.True(Forms("基础数据").Controls("商品资料管理").Visible)
     End Sub
 
 End Class

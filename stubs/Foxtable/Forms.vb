@@ -112,7 +112,9 @@ Namespace Foxtable.WinForm
             Set(value As Object)
                 If BindingField <> "" Then
                     Dim parts = BindingField.Split("."c)
-                    GlobalProperties.Tables(parts(0)).Current(parts(1)) = value
+                    ' With no current row, a bound box has nothing to write to.
+                    Dim row = GlobalProperties.Tables(parts(0)).Current
+                    If row IsNot Nothing Then row(parts(1)) = value
                 Else
                     StoredValue = value
                 End If
