@@ -314,25 +314,6 @@ Public Class DocumentTests
         Assert.Equal("2", Shown(table, num))
     End Sub
 
-    ' The list form shows the current document's lines, read-only.
-    <Theory>
-    <InlineData("入库单信息", "入库单信息", "入库单号", "入库单明细", "采购单ID")>
-    <InlineData("出库单信息", "出库单信息", "出库单号", "出库单明细", "出库单号")>
-    <InlineData("调拨信息", "商品调拨", "调拨单号", "调拨明细", "调拨单号")>
-    Public Sub ListShowsTheCurrentDocumentLinesReadOnly(form As String, table As String, num As String, lines As String, lineNum As String)
-        Dim folder = OpenProject()
-        AddRow(table, num, 1)
-        AddRow(table, num, 2)
-        AddRow(lines, lineNum, 1)
-        AddRow(lines, lineNum, 2)
-        AddRow(lines, lineNum, 2)
-        OpenProject("管理员", folder)
-        Pick(table, num, 2)
-        Forms(form).Open()
-        Assert.Equal("2,2", Shown(form & "_Table2", lineNum))
-        Assert.False(Tables(form & "_Table2").AllowEdit)
-    End Sub
-
     ' The product pickers: a category node filters by 商品类型 (the transfer picker also by the
     ' chosen source warehouse); the root node shows them all.
     <Theory>

@@ -400,9 +400,17 @@ Public Class MasterDataTests
         Assert.Equal({"R1"}, Tables("跟单记录").Rows.Select(Function(r) CStr(r("跟单结果"))))
         Assert.Equal({"L1"}, Tables("相关联系人").Rows.Select(Function(r) CStr(r("联系人"))))
         Assert.Equal({1}, Tables("客户跟进_Table4").Rows.Select(Function(r) CInt(r("客户ID"))))
-        ' A contact added for the customer picked in the window's grid gets that customer's ID.
+        ' Another customer picked in the window's grid (part 026) shows its records; its contact,
+        ' edited, keeps its customer, and a contact added there gets that customer's ID.
         Tables("客户跟进_Table1").Position = 1
         Assert.Equal("C2", Forms("客户跟进").Controls("TextBox1").Value)
+        Assert.Equal({"R2"}, Tables("跟单记录").Rows.Select(Function(r) CStr(r("跟单结果"))))
+        Assert.Equal({"L2"}, Tables("相关联系人").Rows.Select(Function(r) CStr(r("联系人"))))
+        Assert.Equal({2}, Tables("客户跟进_Table4").Rows.Select(Function(r) CInt(r("客户ID"))))
+        Host.Raise("Click_7c5625c2")
+        Tables("相关联系人").Current("联系人") = "L9"
+        Host.Raise("Click_57645e37")
+        Assert.Equal({"1:L1", "2:L9"}, DataTables("相关联系人").Select("", "客户ID").Select(Function(r) r("客户ID") & ":" & r("联系人")))
         Host.Raise("Click_a3afd1dd")
         Tables("相关联系人").Current("联系人") = "L3"
         Host.Raise("Click_57645e37")

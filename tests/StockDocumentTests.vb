@@ -167,17 +167,32 @@ Public Class StockDocumentTests
         Assert.True(CBool(doc("是否盘点")) AndAlso CBool(doc("是否调库")))
     End Sub
 
-    ' 010: while the list form is open its line grid follows the current damage report.
-    <Fact>
-    Public Sub DamageListLinesFollowCurrentReport()
+    ' A list opened from its navigation button shows the current document's lines, read-only; its
+    ' line grid follows the current document (parts 010, 019-025) when it is selected, deleted or
+    ' filtered away.
+    <Theory>
+    <InlineData("d147f3a3", "入库单信息", "入库单信息", "入库单号", "入库单明细", "采购单ID")>
+    <InlineData("3e572024", "出库单信息", "出库单信息", "出库单号", "出库单明细", "出库单号")>
+    <InlineData("3eb34a05", "调拨信息", "商品调拨", "调拨单号", "调拨明细", "调拨单号")>
+    <InlineData("2ba7bbbd", "商品拆分", "商品拆分", "拆分单号", "拆分明细", "拆分单号")>
+    <InlineData("c4d5d486", "商品整合", "商品整合", "整合单号", "整合明细", "整合单号")>
+    <InlineData("9b1831a1", "商品报溢", "商品报溢", "报溢单号", "报溢明细", "报溢单号")>
+    <InlineData("c6527a7c", "商品报损", "商品报损", "报损单号", "报损明细", "报损单号")>
+    <InlineData("9bc789da", "库存盘点", "库存盘点", "盘点单号", "盘点明细", "盘点单号")>
+    Public Sub ListLinesFollowTheCurrentDocument(nav As String, form As String, table As String, num As String, lines As String, lineNum As String)
         OpenProject()
-        AddRow("商品报损", "报损单号", 1) : AddRow("商品报损", "报损单号", 2)
-        AddRow("报损明细", "报损单号", 1) : AddRow("报损明细", "报损单号", 2) : AddRow("报损明细", "报损单号", 2)
-        Forms("商品报损").Open()
-        Tables("商品报损").Position = 1
-        Assert.Equal(2, Tables("商品报损_Table2").Rows.Count)
-        Tables("商品报损").Filter = "False"
-        Assert.Equal(0, Tables("商品报损_Table2").Rows.Count)
+        AddRow(table, num, 1) : AddRow(table, num, 2)
+        AddRow(lines, lineNum, 1) : AddRow(lines, lineNum, 2) : AddRow(lines, lineNum, 2)
+        Host.Raise("Click_" & nav)
+        Dim grid = Tables(form & "_Table2")
+        Assert.False(grid.AllowEdit)
+        Assert.Equal({1}, grid.Rows.Select(Function(r) CInt(r(lineNum))))
+        Tables(table).Position = 1
+        Assert.Equal({2, 2}, grid.Rows.Select(Function(r) CInt(r(lineNum))))
+        Tables(table).Current.Delete()
+        Assert.Equal({1}, grid.Rows.Select(Function(r) CInt(r(lineNum))))
+        Tables(table).Filter = "False"
+        Assert.Equal(0, grid.Rows.Count)
     End Sub
 
     <Theory>
@@ -288,22 +303,6 @@ Public Class StockDocumentTests
             Host.Raise(handler)
             Assert.Equal({state}, Tables(table).Rows.Select(Function(r) CBool(r(flag))))
         Next
-    End Sub
-
-    <Theory>
-    <InlineData("商品报溢", "报溢单号", "报溢明细")>
-    <InlineData("商品报损", "报损单号", "报损明细")>
-    <InlineData("商品拆分", "拆分单号", "拆分明细")>
-    <InlineData("商品整合", "整合单号", "整合明细")>
-    <InlineData("库存盘点", "盘点单号", "盘点明细")>
-    Public Sub ListShowsCurrentDocumentLinesReadOnly(form As String, number As String, detail As String)
-        OpenProject()
-        AddRow(form, number, 1) : AddRow(form, number, 2)
-        AddRow(detail, number, 1) : AddRow(detail, number, 2) : AddRow(detail, number, 2)
-        Tables(form).Position = 1
-        Forms(form).Open()
-        Assert.Equal(2, Tables(form & "_Table2").Rows.Count)
-        Assert.False(Tables(form & "_Table2").AllowEdit)
     End Sub
 
     <Theory>

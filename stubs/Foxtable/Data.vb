@@ -185,6 +185,10 @@ Namespace Foxtable
 
         Public Sub Delete()
             BaseRow.Delete()
+            ' Each grid whose current row this was moves to another at once.
+            For Each t In Host.TableList.Values.Where(Function(x) x.DataTable Is DataTable).ToList()
+                t.Follow()
+            Next
         End Sub
 
         Public Sub Reject()
@@ -217,6 +221,7 @@ Namespace Foxtable
             View = New System.Data.DataView(table.BaseTable)
             Rows = New RowCollection(Me)
             CurrentRow = VisibleRows().FirstOrDefault()
+            Host.CurrentChangedHandlers.TryGetValue(name, CurrentChangedHandler)
         End Sub
 
         ' The rows the grid shows: the view's rows, then rows added here since the filter was set.
@@ -262,10 +267,14 @@ Namespace Foxtable
             If CurrentChangedHandler IsNot Nothing Then Host.Invoke(CurrentChangedHandler, New TableEventArgs(Me))
         End Sub
 
+        ' A grid with rows always has a current one: the first, until the user moves it or it is removed.
+        Friend Sub Follow()
+            If CurrentRow Is Nothing OrElse CurrentRow.RowState = System.Data.DataRowState.Detached OrElse CurrentRow.RowState = System.Data.DataRowState.Deleted Then MoveTo(VisibleRows().FirstOrDefault())
+        End Sub
+
         Public ReadOnly Property Current As Row
             Get
-                ' A grid with rows always has a current one: the first, until the user moves it.
-                If CurrentRow Is Nothing OrElse CurrentRow.RowState = System.Data.DataRowState.Detached OrElse CurrentRow.RowState = System.Data.DataRowState.Deleted Then MoveTo(VisibleRows().FirstOrDefault())
+                Follow()
                 If CurrentRow Is Nothing Then Return Nothing
                 Return New Row(Me, CurrentRow)
             End Get

@@ -17,6 +17,8 @@ Namespace Foxtable
         Friend Shared ReadOnly FormList As New List(Of WinForm.Form)
         Friend Shared ReadOnly UserList As New List(Of UserInfo)
         Friend Shared ReadOnly RedoStack As New List(Of UndoEntry)
+        ' The handler of each grid's CurrentChanged, by the grid's name (a form's grid: "Form_Table1").
+        Friend Shared ReadOnly CurrentChangedHandlers As New Dictionary(Of String, String)
         Public Shared ReadOnly Functions As New FunctionCollection
         Public Shared ReadOnly Commands As New List(Of String)
         Public Shared ProjectPath As String
@@ -39,6 +41,9 @@ Namespace Foxtable
                 UserList.Add(New UserInfo(u.@Name, u.@Group, u.@Roles, CType([Enum].Parse(GetType(UserTypeEnum), u.@Type), UserTypeEnum)))
             Next
             User = UserList.First(Function(u) u.Name = userName)
+            For Each t In project.Element("Tables").Elements("Table")
+                CurrentChangedHandlers(t.@Name) = t.@CurrentChanged
+            Next
             Connect()
             ' A data table's events and its columns that the host itself fills: AutoNumber columns
             ' (numbered when a row is added) and expression columns (computed, not stored).
@@ -49,9 +54,6 @@ Namespace Foxtable
                     If c.@AutoNumber = "True" Then table.AutoNumbers.Add(c.@Name)
                     If c.@Expression IsNot Nothing Then table.BaseTable.Columns.Add(c.@Name, GetType(Double), c.@Expression)
                 Next
-            Next
-            For Each t In project.Element("Tables").Elements("Table")
-                TableList(t.@Name).CurrentChangedHandler = t.@CurrentChanged
             Next
             For Each f In project.Element("Forms").Elements("Form")
                 Dim form As New WinForm.Form(f.@Name, f.@Table) With {.Layout = f}
@@ -113,6 +115,7 @@ Namespace Foxtable
             FormList.Clear()
             UserList.Clear()
             RedoStack.Clear()
+            CurrentChangedHandlers.Clear()
             Commands.Clear()
             Functions.Clear()
             RibbonButtons.Clear()

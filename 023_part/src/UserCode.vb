@@ -1,0 +1,22 @@
+Option Compare Text
+
+Imports Foxtable
+
+Public Module UserCode
+
+    Public Sub CurrentChanged(ByVal e As Foxtable.TableEventArgs)
+        ' While the list is open, its line grid shows the current merge's lines, as its AfterLoad set it.
+        If Forms("商品整合").Opened Then
+            Dim t As Table = Tables("商品整合_Table2")
+            With Tables("商品整合")
+                If .Current Is Nothing Then
+                    t.Filter = False
+                Else
+                    t.Filter = "整合单号 = " & .Current("整合单号")
+                End If
+            End With
+        End If
+
+    End Sub
+
+End Module
