@@ -100,11 +100,16 @@ Namespace Foxtable
                 r = BaseTable.NewRow()
                 BaseTable.Rows.Add(r)
                 ' Every grid over this table shows the new row, whatever its filter.
-                For Each t In Host.TableList.Values.Where(Function(x) x.DataTable Is Me)
+                For Each t In Grids()
                     t.Pinned.Add(r)
                 Next
             Next
             Return Wrap(r)
+        End Function
+
+        ' The grids over this table (a copy: a handler they raise may build others).
+        Friend Function Grids() As List(Of Table)
+            Return Host.TableList.Values.Where(Function(x) x.DataTable Is Me).ToList()
         End Function
 
         Public Sub Save()
@@ -186,7 +191,7 @@ Namespace Foxtable
         Public Sub Delete()
             BaseRow.Delete()
             ' Each grid whose current row this was moves to another at once.
-            For Each t In Host.TableList.Values.Where(Function(x) x.DataTable Is DataTable).ToList()
+            For Each t In DataTable.Grids()
                 t.Follow()
             Next
         End Sub
