@@ -4,7 +4,7 @@ Imports Xunit
 
 ' The slips of issues 10, 16 and 19: the dashboard counters of 基础数据, the row-count guards on empty
 ' tables, the backup's file, the customer added from the navigation form, the document forms'
-' buttons, the order total box and the shipped 授权 rows.
+' buttons and the order total box.
 Public Class SlipTests
 
     <Fact>
@@ -106,24 +106,6 @@ Public Class SlipTests
         OpenProject("管理员", folder)
         Dim saved = DataTables(table).DataRows.Single()
         Assert.Equal("2.5|2.5", saved(total) & "|" & saved("欠款金额"))
-    End Sub
-
-    ' A user ticked on a shipped 授权 row in the permission editor loses that control after reopening.
-    <Fact>
-    Public Sub PermissionTickTakesEffectAfterReopening()
-        Dim folder = OpenProject()
-        Host.Raise("Click_73249eaa")
-        Dim form = Forms("授权")
-        Dim tv1 As WinForm.TreeView = form.Controls("TreeView1"), tv2 As WinForm.TreeView = form.Controls("TreeView2")
-        tv1.SelectedNode = tv1.Nodes("基础数据").Nodes("仓库设置")
-        Host.Raise("AfterSelectNode_ef18c5d1", node:=tv1.SelectedNode)
-        tv2.Focused = True
-        tv2.Nodes("仓管员").Nodes("仓管员").Checked = True
-        Host.Raise("AfterCheckNode_1d2c75eb", node:=tv2.Nodes("仓管员").Nodes("仓管员"))
-        Host.Raise("Click_de1673eb")
-        OpenProject("仓管员", folder)
-        Assert.False(Forms("基础数据").Controls("仓库设置").Visible)
-        Assert.True(Forms("基础数据").Controls("商品资料管理").Visible)
     End Sub
 
 End Class

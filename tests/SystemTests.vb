@@ -76,6 +76,10 @@ Public Class SystemTests
         ' Opened again, the form starts from its design: each user once.
         Host.Raise("Click_73249eaa")
         Assert.Equal(2, CType(form.Controls("TreeView2"), WinForm.TreeView).AllNodes.Count)
+        ' The shipped rows take effect for the user they name (issue 19).
+        OpenProject("仓管员", folder)
+        Assert.False(Nav("入库管理").Enabled)
+        Assert.False(Nav("仓库设置").Visible)
         OpenProject("管理员", folder)
         Assert.Equal("仓管员", Users(GlobalProperties.DataTables("授权").Find("模块 = '入库管理' And 子模块 Is Null")))
         ' Unticking every user clears 用户.
