@@ -214,6 +214,25 @@ Public Class StockDocumentTests
         Assert.Equal({True, True, False, False}, {"Button4", "Button5", "Button8", "Button7"}.Select(Function(b) Forms(form).Controls(b).Enabled))
     End Sub
 
+    ' Opened from the host's form menu on an empty table (as the start opens a named form), a
+    ' document form shows no lines.
+    <Theory>
+    <InlineData("入库单管理", "入库单明细")>
+    <InlineData("出库单管理", "出库单明细")>
+    <InlineData("调拨明细", "调拨明细")>
+    <InlineData("拆分管理", "拆分明细")>
+    <InlineData("整合管理", "整合明细")>
+    <InlineData("报损管理", "报损明细")>
+    <InlineData("报溢管理", "报溢明细")>
+    <InlineData("盘点管理", "盘点明细")>
+    Public Sub DocumentFormOpenedWithNoDocumentShowsNoLines(form As String, lines As String)
+        OpenProject()
+        AddRow(lines)
+        Forms(form).Open()
+        Assert.True(Forms(form).Opened)
+        Assert.Equal(0, Tables(lines).Rows.Count)
+    End Sub
+
     <Theory>
     <InlineData("Click_d30adb7f", "报溢管理", "商品报溢", "报溢商品不能为空!!")>
     <InlineData("Click_df037dd6", "报损管理", "商品报损", "报损商品不能为空!!")>

@@ -278,7 +278,7 @@ End Sub
 
 #Region "商品报损"
 Public Sub AfterLoad_802af73c(ByVal e As  Foxtable.FormEventArgs)
-	 GlobalProperties.Tables("商品报损").Current("报损日期") = Now()
+	 If GlobalProperties.Tables("商品报损").Current IsNot Nothing Then GlobalProperties.Tables("商品报损").Current("报损日期") = Now()
 
     Dim Ds = GlobalProperties.Tables("报损明细")
     Dim Mas = GlobalProperties.Tables("商品报损")

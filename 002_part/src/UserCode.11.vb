@@ -389,7 +389,7 @@ Partial Public Module UserCode
     Public Sub AfterLoad_99b03931(ByVal e As Foxtable.FormEventArgs)
         '窗体 商品报溢:加载之后事件
         With Tables("商品报溢").Current
-            .Item("报溢日期") = Now
+            If Tables("商品报溢").Current IsNot Nothing Then .Item("报溢日期") = Now
         End With
 
         With Tables("报溢明细")

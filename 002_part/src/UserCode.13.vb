@@ -184,7 +184,7 @@ Partial Public Module UserCode
     Public Sub AfterLoad_a7498efb(ByVal e As Foxtable.FormEventArgs)
         Dim row1 As Foxtable.Row = Tables("商品整合").Current
         ' Opening the form always overwrites the merge date with the current time.
-        row1("整合日期") = Now()
+        If row1 IsNot Nothing Then row1("整合日期") = Now()
 
         '更新明细表的筛选
         Dim Detail As Foxtable.Table = Tables("整合明细")
@@ -463,7 +463,7 @@ Partial Public Module UserCode
     Public Sub AfterLoad_b63e9890(ByVal e As Foxtable.FormEventArgs)
         Dim row1 As Foxtable.Row = Tables("商品拆分").Current
         ' Opening the form always overwrites the split date with the current time.
-        row1("拆分日期") = Now()
+        If row1 IsNot Nothing Then row1("拆分日期") = Now()
 
         '更新明细表的筛选
         Dim Detail As Foxtable.Table = Tables("拆分明细")

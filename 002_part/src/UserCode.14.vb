@@ -504,7 +504,7 @@ Partial Public Module UserCode
     Public Sub AfterLoad_c603bbf9(ByVal e As Foxtable.FormEventArgs)
         Dim total As String = e.Form.Controls("TextBox7").value
         Dim r As Row = Tables("出库单信息").Current
-        r("日期") = Now()
+        If r IsNot Nothing Then r("日期") = Now()
 
         'child
         Dim t As Table = Tables("出库单明细"), m As Table = Tables("出库单信息")
@@ -517,7 +517,7 @@ Partial Public Module UserCode
         m = Nothing
 
 
-        total = r("实收总金额")
+        If r IsNot Nothing Then total = r("实收总金额")
         e.Form.Controls("Button8").Enabled = False
         e.Form.Controls("Button7").Enabled = False
     End Sub

@@ -5,7 +5,7 @@ Partial Public Module UserCode
 
     Public Sub AfterLoad_ebe37b60(ByVal e As Foxtable.FormEventArgs)
         Dim r As Row = Tables("库存盘点").Current
-        r("盘点日期") = Now
+        If r IsNot Nothing Then r("盘点日期") = Now
         Dim tb As Table = Tables("盘点明细")
         Dim OrderTable As Table = Tables("库存盘点")
         If OrderTable.Current Is Nothing Then

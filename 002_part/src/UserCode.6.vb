@@ -343,7 +343,7 @@ Partial Public Module UserCode
         Dim row As Row = GlobalProperties.Tables("入库单信息").Current
         Dim money As Single
         money = CSng(e.Form.Controls("TextBox7").value)
-        row("日期") = Now()
+        If row IsNot Nothing Then row("日期") = Now()
 
         Dim dt As Table = GlobalProperties.Tables("入库单明细")
         Dim parentDt As Table = GlobalProperties.Tables("入库单信息")

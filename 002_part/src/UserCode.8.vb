@@ -20,7 +20,7 @@ Partial Public Module UserCode
         zd = Tables("商品调拨").Current
         ' Each time the form loads, the current transfer's date is stamped with the current time,
         ' replacing any earlier value.
-        zd("调拨日期") = Now()
+        If zd IsNot Nothing Then zd("调拨日期") = Now()
 
         Dim dt As Table
         dt = Tables("调拨明细")
@@ -35,7 +35,7 @@ Partial Public Module UserCode
         End If
 
 
-        zje = zd("总金额")
+        If zd IsNot Nothing Then zje = zd("总金额")
 
         e.Form.Controls("Button8").Enabled = false
         e.Form.Controls("Button7").Enabled = false
