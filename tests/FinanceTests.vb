@@ -86,7 +86,8 @@ Public Class FinanceTests
         Assert.Equal(balance, Bank("工行"))
     End Sub
 
-    ' Each save checks its required fields in turn: the first missing one is reported, nothing saved.
+    ' Each save checks its required fields, then the chosen bank account, in turn: the first missing
+    ' one is reported, nothing saved or changed.
     <Theory>
     <InlineData("Click_0e030030", "Click_25bd0ef5", "采购付款", "采购付款", "", "付款金额不能为空!")>
     <InlineData("Click_49e20616", "Click_bfdcaab0", "销售收款", "销售收款", "", "收款金额不能为空!")>
@@ -102,6 +103,11 @@ Public Class FinanceTests
     <InlineData("Click_49e4e1dd", "Click_00c871d3", "添加转账", "转账信息", "", "转出账户不能为空!")>
     <InlineData("Click_49e4e1dd", "Click_00c871d3", "添加转账", "转账信息", "转出账户=工行", "转入账户不能为空!")>
     <InlineData("Click_49e4e1dd", "Click_00c871d3", "添加转账", "转账信息", "转出账户=工行;转入账户=工行", "金额不能为空!")>
+    <InlineData("Click_0e030030", "Click_25bd0ef5", "采购付款", "采购付款", "付款金额=100", "银行账户不能为空!")>
+    <InlineData("Click_49e20616", "Click_bfdcaab0", "销售收款", "销售收款", "收款金额=100", "银行账户不能为空!")>
+    <InlineData("Click_08c61a2e", "Click_92640bd4", "其他支出", "采购付款", "付款项目=房租;付款金额=100", "银行账户不能为空!")>
+    <InlineData("Click_04210bc7", "Click_b00b2007", "其他收入", "销售收款", "收款项目=利息;收款金额=100", "银行账户不能为空!")>
+    <InlineData("Click_09d1d484", "Click_cc3fc0a7", "添加存取款", "存取款信息", "操作类型=存款;金额=100", "银行账户不能为空!")>
     Public Sub SaveReportsTheFirstMissingField(opener As String, saver As String, form As String, table As String, fields As String, message As String)
         OpenWithDocuments()
         Tables("入库单信息").Position = 0
@@ -112,6 +118,7 @@ Public Class FinanceTests
         Assert.True(Forms(form).Opened)
         Assert.Equal(DataRowState.Added, Tables(table).Current.DataRow.RowState)
         Assert.Equal(1000.0, Bank("工行"))
+        Assert.Equal({500.0, 500.0}, {Tables("入库单信息").Current("欠款金额"), Tables("出库单信息").Current("欠款金额")})
     End Sub
 
     <Fact>

@@ -159,6 +159,8 @@ Partial Public Module UserCode
             MessageBox.Show("付款项目不能为空!")
         ElseIf Tables("采购付款").Current.IsNull("付款金额") Then
             MessageBox.Show("付款金额不能为空!")
+        ElseIf DataTables("银行账户信息").Find("[名称] = '" & yh & "'") Is Nothing Then
+            MessageBox.Show("银行账户不能为空!")
 
         Else
             Dim Dr As Foxtable.DataRow = DataTables("银行账户信息").Find("[名称] = '" & yh & "'")

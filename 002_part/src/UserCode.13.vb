@@ -366,13 +366,15 @@ Partial Public Module UserCode
         Dim Rows As Foxtable.Row = Tables("销售收款").Current
         Dim AccountName As String = e.Form.Controls("ComboBox3").value
 
-        ' Both checks run before any balance changes; on a missing project or amount the form
-        ' stays open and nothing is saved.
+        ' The checks run before any balance changes; on a missing project, amount or account the
+        ' form stays open and nothing is saved.
         If Foxtable.GlobalProperties.Tables("销售收款").Current.IsNull("收款项目") Then
             System.Windows.Forms.MessageBox.Show("收款项目不能为空!")
 
         ElseIf Foxtable.GlobalProperties.Tables("销售收款").Current.IsNull("收款金额") Then
             System.Windows.Forms.MessageBox.Show("收款金额不能为空!")
+        ElseIf Foxtable.GlobalProperties.DataTables("银行账户信息").Find("[名称] = '" & Replace(AccountName, "'", "''") & "'") Is Nothing Then
+            System.Windows.Forms.MessageBox.Show("银行账户不能为空!")
 
         Else
             Dim Rows1 As Foxtable.DataRow

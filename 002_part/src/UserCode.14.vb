@@ -340,7 +340,7 @@ Partial Public Module UserCode
 
     ''' <summary>
     ''' Takes a payment for the current outbound order. Only users with the 收款 role may post, and a
-    ''' blank amount stops before anything is changed.
+    ''' blank amount or an account not found stops before anything is changed.
     ''' </summary>
     Public Sub Click_bfdcaab0(ByVal e As Foxtable.ControlEventArgs)
         If User.IsRole("收款") Then
@@ -349,6 +349,10 @@ Partial Public Module UserCode
             srow = Tables("销售收款").Current
             If Tables("销售收款").Current.IsNull("收款金额") Then
                 MessageBox.Show("收款金额不能为空!")
+                Exit Sub
+            End If
+            If DataTables("银行账户信息").Find("[名称] = '" & e.Form.Controls("ComboBox3").value & "'") Is Nothing Then
+                MessageBox.Show("银行账户不能为空!")
                 Exit Sub
             End If
             ' The payment comes off the order's outstanding amount. A result of zero or less marks

@@ -71,6 +71,9 @@ Partial Public Module UserCode
         ElseIf Tables("存取款信息").Current.IsNull("金额") Then
             MessageBox.Show("金额不能为空!")
             Exit Sub
+        ElseIf DataTables("银行账户信息").Find("[名称] = '" & e.Form.Controls("ComboBox2").value & "'") Is Nothing Then
+            MessageBox.Show("银行账户不能为空!")
+            Exit Sub
         End If
 
         Dim value As Double = e.Form.Controls("TextBox1").value

@@ -136,6 +136,8 @@ Sub Click_25bd0ef5(ByVal e As Foxtable.ControlEventArgs)
         Dim row2 As Foxtable.Row = Tables("采购付款").Current
         If Tables("采购付款").Current.IsNull("付款金额") Then
             MessageBox.Show("付款金额不能为空!")
+        ElseIf DataTables("银行账户信息").Find("[名称] = '" & e.Form.Controls("ComboBox3").value & "'", "", 0) Is Nothing Then
+            MessageBox.Show("银行账户不能为空!")
         Else
             ' Debt drops by the payment amount, and the receipt counts as settled once the balance
             ' is zero or below, overpayment included. Example: 500 - 200 = 300 stays open; 500 -
