@@ -129,6 +129,8 @@ Public Class DocumentTests
         Assert.Equal("P1|P1名|红|L|个|2.5|1|1|2.5", Values(lines(0), "货品编号,货品名称,颜色,规格,单位,进价,数量,调拨单号,总金额"))
         lines(0)("数量") = 4
         lines(1)("数量") = 2
+        ' A line whose product neither warehouse holds is skipped.
+        AddRow("调拨明细", "调拨单号", 1, "货品编号", "X9", "数量", 1)
         Assert.Equal(10.0, lines(0)("总金额"))
         Assert.Equal(15.0, f.Controls("TextBox4").Value)
         Assert.Equal({"已保存!!"}, Messages(Sub() Host.Raise("Click_d0d3b15e")))
@@ -137,7 +139,7 @@ Public Class DocumentTests
         Host.Raise("Click_57a77b2b")
         OpenProject("管理员", folder)
         Assert.Equal("1|15|True", Values(DataTables("商品调拨").DataRows.Single(), "调拨单号,总金额,是否审核"))
-        Assert.Equal({6, 4, 8, 3}, {Stock("P1", "WH01"), Stock("P1", "WH02"), Stock("P2", "WH01"), Stock("P2", "WH02")})
+        Assert.Equal({6, 4, 8, 3, -1}, {Stock("P1", "WH01"), Stock("P1", "WH02"), Stock("P2", "WH01"), Stock("P2", "WH02"), Stock("X9", "WH02")})
         Dim created = DataTables("商品资料").Find("商品编号 = 'P1' And 仓库ID = 'WH02'")
         Assert.Equal("P1名|饮料|2.5", Values(created, "商品名称,商品类型,最新进价"))
     End Sub

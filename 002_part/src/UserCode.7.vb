@@ -42,8 +42,10 @@ Partial Public Module UserCode
                         End With
                     Else
                         ' With no destination row, a new one is made by copying every column of
-                        ' the source warehouse's row for the same product.
+                        ' the source warehouse's row for the same product; with neither, the line
+                        ' is skipped.
                         Dim daoru As DataRow = GlobalProperties.DataTables("商品资料").Find("[仓库ID]  = '" & row("调出仓库") & "'And [商品编号] = '" & rowss.Item("货品编号") & "'", "", 0)
+                        If daoru Is Nothing Then Continue For
                         Dim addrow1 As DataRow = GlobalProperties.DataTables("商品资料").AddNew(1)
                         For Each col As DataCol In GlobalProperties.DataTables("商品资料").DataCols
                             addrow1(col.Name) = daoru(col.Name)
