@@ -391,7 +391,7 @@ Public Sub Click_84105743(ByVal e As  Foxtable.ControlEventArgs)
     ' 创建分组字段定义
     gb.Groups.AddDef("收款日期", DateGroupEnum.Year, "年")
     ' 创建分组字段定义
-    gb.Groups.AddDef("收款日期", "月")
+    gb.Groups.AddDef("收款日期", DateGroupEnum.Month, "月")
 
     ' 创建汇总字段定义
     gb.Totals.AddDef("收款金额", false)

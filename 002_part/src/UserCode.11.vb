@@ -334,7 +334,7 @@ Partial Public Module UserCode
         '计算环比、同比和占全年销售额的比例
         Dim jst As New Foxtable.GroupTableBuilder("出库单统计", DataTables("出库单信息"))
         ' Sales are grouped by month of 日期, then by 业务员 within each month.
-        jst.Groups.AddDef("日期", "月")
+        jst.Groups.AddDef("日期", Foxtable.DateGroupEnum.Month, "月")
         jst.Groups.AddDef("业务员")
         jst.Totals.AddDef("实收总金额", True)
         jst.Subtotal = True                         '汇总

@@ -336,7 +336,7 @@ Partial Public Module UserCode
         Dim Builder As New Foxtable.GroupTableBuilder("支出统计", Foxtable.GlobalProperties.DataTables("采购付款"))
         Builder.Groups.AddDef("付款日期", DateGroupEnum.Year, "年")
         ' Same summary as the weekly one, grouped by month within each year.
-        Builder.Groups.AddDef("付款日期", "月")
+        Builder.Groups.AddDef("付款日期", DateGroupEnum.Month, "月")
         Builder.Totals.AddDef("付款金额", False)
         Builder.GrandProportion = True
         Builder.SamePeriodGrowth = True

@@ -371,7 +371,7 @@ Partial Public Module UserCode
         ' Groups are by month of 日期 and then by 出库单类型, with 实收总金额 totalled.
         Dim dtb As New GroupTableBuilder("出库单统计", DataTables("出库单信息"))
         With dtb
-            .Groups.AddDef("日期", "月")
+            .Groups.AddDef("日期", DateGroupEnum.Month, "月")
             .Groups.AddDef("出库单类型")
             .Totals.AddDef("实收总金额", True)
             .Subtotal = True                                    '是否显示小计

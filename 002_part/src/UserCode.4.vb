@@ -330,7 +330,7 @@ Partial Public Module UserCode
         Dim B As New CrossTableBuilder("入库单统计", GlobalProperties.DataTables("入库单信息"))
         ' Rows are grouped by month of 日期. Columns are split by warehouse, then by receipt type,
         ' each carrying both amounts.
-        B.HGroups.AddDef("日期", "月")
+        B.HGroups.AddDef("日期", DateGroupEnum.Month, "月")
         B.VGroups.AddDef("仓库ID")
         B.VGroups.AddDef("入库单类型")
         B.Totals.AddDef("实付总金额", "实付总金额", False)

@@ -242,7 +242,7 @@ Partial Public Module UserCode
         Dim builder = New GroupTableBuilder("出库单统计", GlobalProperties.DataTables("出库单信息"))
         ' Sales are grouped by month, then by warehouse. GroupProportion gives each warehouse's
         ' share of its month.
-        builder.Groups.AddDef("日期", "月")
+        builder.Groups.AddDef("日期", DateGroupEnum.Month, "月")
         builder.Groups.AddDef("仓库ID")
         builder.Totals.AddDef("实收总金额", True)
         builder.Subtotal = True

@@ -45,17 +45,6 @@ Namespace Foxtable
             Return CDbl(v)
         End Function
 
-        Function DateGroupOf(text As String) As DateGroupEnum
-            Select Case text
-                Case "年" : Return DateGroupEnum.Year
-                Case "季" : Return DateGroupEnum.Quarter
-                Case "月" : Return DateGroupEnum.Month
-                Case "周" : Return DateGroupEnum.Week
-                Case "日" : Return DateGroupEnum.Day
-                Case Else : Return DateGroupEnum.None
-            End Select
-        End Function
-
         ' Adds a built table to DataTables and Tables under its name.
         Sub Register(table As System.Data.DataTable)
             Dim data As New DataTable(table.TableName, table)
@@ -119,10 +108,8 @@ Namespace Foxtable
         Public Sub AddDef(name As String)
             Add(New GroupDef With {.Name = name, .Caption = name})
         End Sub
-        ' The second argument is a date group (年, 季, 月, 周, 日) or else a caption.
-        Public Sub AddDef(name As String, text As String)
-            Dim g = DateGroupOf(text)
-            Add(New GroupDef With {.Name = name, .DateGroup = g, .Caption = text})
+        Public Sub AddDef(name As String, caption As String)
+            Add(New GroupDef With {.Name = name, .Caption = caption})
         End Sub
         Public Sub AddDef(name As String, dateGroup As DateGroupEnum, caption As String)
             Add(New GroupDef With {.Name = name, .DateGroup = dateGroup, .Caption = caption})
