@@ -272,7 +272,9 @@ Public Class MasterDataTests
     <InlineData("Click_02d68236,Click_ea11cfb2", "A\A1", "A(A2),B", False)>
     <InlineData("Click_02d68236,Click_f578de9d", Nothing, "A(A1,A2),B", False)>
     <InlineData("Click_7926c1e6,Click_16e1a522", "A\A2", "A(A1,新节点,A2),B", True)>
-    <InlineData("Click_7b1819e9,Click_3a7c26fb", "A\A1", "A(A1,A2),B,新节点", True)>
+    <InlineData("Click_7926c1e6,Click_16e1a522", Nothing, "A(A1,A2),B", False)>
+    <InlineData("Click_7b1819e9", "A\A1", "A(A1(新节点),A2),B", True)>
+    <InlineData("Click_3a7c26fb", "A\A1", "A(A1,A2),B,新节点", True)>
     <InlineData("Click_8d619ce2,Click_f578de9d", "B", "A(A1,A2),B(新节点)", True)>
     <InlineData("Click_9e4e179b,Click_29cda550", "B", "A(A1,A2),B", True)>
     <InlineData("Click_d57c6ab7,Click_f8fee90b", "A\A2", "A(A2,A1),B", False)>

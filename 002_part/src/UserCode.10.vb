@@ -65,6 +65,7 @@ End Sub
 Public Sub Click_7926c1e6(ByVal e As  Foxtable.ControlEventArgs)
 	 Dim Tv As WinForm.TreeView = ctype(e.Form.Controls("TreeView1"),WinForm.TreeView)
     Dim Tv1 As WinForm.TreeNode = Tv.SelectedNode
+    If Tv1 Is Nothing Then Exit Sub
     ' Inserting at the selected node's index places the new node just before it, at the same
     ' level.
     Dim Index As Integer = Tv1.Index
@@ -143,8 +144,8 @@ End Sub
 #Region "新增子结点_Click"
 Public Sub Click_7b1819e9(ByVal e As  Foxtable.ControlEventArgs)
 	 Dim Tv As WinForm.TreeView = ctype(e.Form.Controls("TreeView1"),WinForm.TreeView)
-    ' Tv.Nodes.Add always adds at root level, whatever node is selected.
-    Dim Tv1 As WinForm.TreeNode = Tv.Nodes.Add("新节点")    '调用TreeView控件的Add方法添加结点
+    ' The new node goes under the selected node, or at root level when no node is selected.
+    Dim Tv1 As WinForm.TreeNode = If(Tv.SelectedNode Is Nothing, Tv.Nodes, Tv.SelectedNode.Nodes).Add("新节点")    '调用TreeView控件的Add方法添加结点
     Tv.SelectedNode = Tv1       '将插入的结点设置为选中结点
     Tv.Select()                 '将光标焦点置于TreeView控件中
     Tv.BeginEdit()              '开始在TreeView控件中编辑当前结点

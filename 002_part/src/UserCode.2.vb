@@ -120,6 +120,7 @@ Partial Public Module UserCode
     Public Sub Click_16e1a522(ByVal e As Foxtable.ControlEventArgs)
         Dim tv1 As WinForm.TreeView = e.Form.Controls("TreeView1")
         Dim node As WinForm.TreeNode = tv1.SelectedNode
+        If node Is Nothing Then Exit Sub
         ' The new node takes the selected node's index, so it is inserted before it among the same
         ' siblings.
         Dim index As Integer = node.Index
