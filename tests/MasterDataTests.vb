@@ -115,6 +115,8 @@ Public Class MasterDataTests
         AddRow(table)
         Tables(table).Position = 1
         Dim doomed = Tables(table).Current.DataRow
+        ' Saved rows are locked, and a locked row is not deleted until it is unlocked.
+        doomed.Locked = True
         Host.Raise(handler)
         Assert.Equal(1, DataTables(table).DataRows.Count)
         Assert.DoesNotContain(doomed, DataTables(table).DataRows)

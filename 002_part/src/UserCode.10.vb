@@ -136,6 +136,7 @@ End Sub
 Public Sub Click_7ab95e5c(ByVal e As  Foxtable.ControlEventArgs)
 	 ' Rows.Count > 0 keeps Delete from running when there is no current row.
 	 If GlobalProperties.Tables("仓库信息").Rows.Count > 0 Then
+        GlobalProperties.Tables("仓库信息").Current.Locked = False
         GlobalProperties.Tables("仓库信息").Current.Delete()
     End If
 End Sub

@@ -137,6 +137,7 @@ Partial Public Module UserCode
 
     Public Sub Click_17616e2d(ByVal e As Foxtable.ControlEventArgs)
         If Tables("供应商信息").Rows.Count > 0 Then
+            Tables("供应商信息").Current.Locked = False
             Tables("供应商信息").Current.Delete()
 
         End If

@@ -188,7 +188,9 @@ Namespace Foxtable
             Host.Save(DataTable, {BaseRow})
         End Sub
 
+        ' A locked row is not deleted.
         Public Sub Delete()
+            If Locked Then Return
             BaseRow.Delete()
             ' Each grid whose current row this was moves to another at once.
             For Each t In DataTable.Grids()
