@@ -278,6 +278,14 @@ Public Class StockDocumentTests
     <InlineData("Click_7605a82f", "商品拆分", "是否审核")>
     <InlineData("Click_40632c77", "商品整合", "是否审核")>
     <InlineData("Click_f46c2a1c", "库存盘点", "是否调库")>
+    <InlineData("Click_51f10aa8", "入库单信息", "是否审核")>
+    <InlineData("Click_6e6165ff", "出库单信息", "是否审核")>
+    <InlineData("Click_8c00ab4b", "商品调拨", "是否审核")>
+    <InlineData("Click_77e35224", "商品拆分", "是否审核")>
+    <InlineData("Click_2d3b72fb", "商品整合", "是否审核")>
+    <InlineData("Click_aa35e754", "商品报损", "是否审核")>
+    <InlineData("Click_bb0d6cc0", "商品报溢", "是否审核")>
+    <InlineData("Click_fbbaddc4", "库存盘点", "是否调库")>
     Public Sub DeleteOnlyUnapprovedDocument(handler As String, table As String, flag As String)
         OpenProject()
         AddRow(table, flag, True) : AddRow(table, flag, False)

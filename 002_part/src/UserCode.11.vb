@@ -6,7 +6,7 @@ Partial Public Module UserCode
 
     Public Sub Click_8c00ab4b(ByVal e As Foxtable.ControlEventArgs)
         '单击 按钮:取消本次
-        If Tables("商品调拨").Rows.Count > 0 Then
+        If Tables("商品调拨").Rows.Count > 0 AndAlso Tables("商品调拨").Current("是否审核") = False Then
             ' A locked row cannot be deleted, so the lock is cleared before Delete.
             Tables("商品调拨").Current.Locked = False
             Tables("商品调拨").Current.Delete()     '删除商品调拨里的这一行

@@ -229,7 +229,7 @@ Partial Public Module UserCode
 
     Public Sub Click_aa35e754(ByVal e As Foxtable.ControlEventArgs)
         '报损
-        If Foxtable.GlobalProperties.Tables("商品报损").Rows.Count > 0 Then
+        If Foxtable.GlobalProperties.Tables("商品报损").Rows.Count > 0 AndAlso Foxtable.GlobalProperties.Tables("商品报损").Current("是否审核") = False Then
             ' After the current loss report is deleted, Button5 is disabled and Button8 enabled.
             Foxtable.GlobalProperties.Tables("商品报损").Current.Locked = False
             Foxtable.GlobalProperties.Tables("商品报损").Current.Delete()

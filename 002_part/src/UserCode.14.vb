@@ -109,7 +109,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_bb0d6cc0(ByVal e As Foxtable.ControlEventArgs)
-        If Tables("商品报溢").Rows.Count > 0 Then
+        If Tables("商品报溢").Rows.Count > 0 AndAlso Tables("商品报溢").Current("是否审核") = False Then
             ' The lock is cleared first so the delete is not refused on a locked document. The row
             ' count check ensures there is a current row.
             Tables("商品报溢").Current.Locked = False

@@ -58,7 +58,7 @@ Partial Public Module UserCode
     '删除库存盘点
     Public Sub Click_fbbaddc4(ByVal e As Foxtable.ControlEventArgs)
         ' Guard so Current exists before it is unlocked and deleted.
-        If GlobalProperties.Tables("库存盘点").Rows.Count > 0 Then
+        If GlobalProperties.Tables("库存盘点").Rows.Count > 0 AndAlso GlobalProperties.Tables("库存盘点").Current("是否调库") = False Then
             GlobalProperties.Tables("库存盘点").Current.Locked = False
             GlobalProperties.Tables("库存盘点").Current.Delete()
             e.Form.Controls("Button5").Enabled = False

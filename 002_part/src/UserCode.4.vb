@@ -104,7 +104,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_2d3b72fb(ByVal e As Foxtable.ControlEventArgs) '每一窗体的每一控件的特定事件发生时运行,e.Form表示事件源窗体
-        If GlobalProperties.Tables("商品整合").Rows.Count > 0 Then
+        If GlobalProperties.Tables("商品整合").Rows.Count > 0 AndAlso GlobalProperties.Tables("商品整合").Current("是否审核") = False Then
             ' Current is only read when the table has rows. The row is unlocked first so the
             ' delete is not refused on a locked record.
             GlobalProperties.Tables("商品整合").Current.Locked = False

@@ -123,7 +123,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_51f10aa8(ByVal e As Foxtable.ControlEventArgs)
-        If GlobalProperties.Tables("入库单信息").Rows.Count > 0 Then
+        If GlobalProperties.Tables("入库单信息").Rows.Count > 0 AndAlso GlobalProperties.Tables("入库单信息").Current("是否审核") = False Then
             '删除行
             GlobalProperties.Tables("入库单信息").Current.Locked = False '取消保护
             GlobalProperties.Tables("入库单信息").Current.Delete()

@@ -566,7 +566,7 @@ Partial Public Module UserCode
 
     Public Sub Click_6e6165ff(ByVal e As Foxtable.ControlEventArgs)
         '请在此处输入事件代码
-         if Tables("出库单信息").Rows.Count > 0 Then
+         if Tables("出库单信息").Rows.Count > 0 AndAlso Tables("出库单信息").Current("是否审核") = False Then
         Tables("出库单信息").Current.Locked = false
             Tables("出库单信息").Current.Delete()
             ' After a delete, Button5 is disabled and Button8 enabled until the form changes them

@@ -426,8 +426,8 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_77e35224(ByVal e As Foxtable.ControlEventArgs) '按钮 Click 
-        ' This delete does not look at 是否审核; afterwards Button5 is disabled and Button8 enabled.
-        If Tables("商品拆分").Rows.Count > 0 Then
+        ' Only an unapproved split is deleted; afterwards Button5 is disabled and Button8 enabled.
+        If Tables("商品拆分").Rows.Count > 0 AndAlso Tables("商品拆分").Current("是否审核") = False Then
             Tables("商品拆分").Current.Locked = False
             Tables("商品拆分").Current.Delete()
             e.Form.Controls("Button5").Enabled = (False)
