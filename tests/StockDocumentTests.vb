@@ -152,6 +152,8 @@ Public Class StockDocumentTests
         Host.Raise("Click_66c8f334")
         Assert.NotNull(Tables("库存盘点").Current("盘点日期"))
         Header("盘点管理", 8)
+        ' Applied before it has lines, the stocktake changes nothing and can be applied later.
+        Host.Raise("Click_db46f067")
         Host.Raise("Click_df93a88e")
         Dim lines = DataTables("盘点明细").Select("盘点单号 = 8", "货品编号")
         Assert.Equal({"P1:50:50", "P2:20:20"}, lines.Select(Function(r) r("货品编号") & ":" & r("数量") & ":" & r("盘点数")))

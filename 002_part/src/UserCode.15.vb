@@ -408,13 +408,13 @@ Partial Public Module UserCode
             ' 是否调库 marks a stocktake already applied, so a second press only shows the warning
             ' instead of overwriting stock again.
             If row1.Item("是否调库") = False Then
-                ' The flag is set on the current row before the detail rows are read. The save
-                ' below runs only when the stocktake has detail rows.
-                row1.Item("是否调库") = True
-                e.Form.Controls("Button10").Enabled = False
+                ' The flag is set, the button disabled and the save below run only when the
+                ' stocktake has detail rows.
                 Dim key As Integer = e.Form.Controls("TextBox1").value
                 Dim list As List(Of DataRow) = DataTables("盘点明细").Select("盘点单号 =" & key)
                 If list.Count > 0 Then
+                    row1.Item("是否调库") = True
+                    e.Form.Controls("Button10").Enabled = False
                     For Each row As DataRow In list
                         ' Each detail is matched on both warehouse and item number, because the
                         ' same item can have separate goods rows per warehouse. Details with no
