@@ -170,7 +170,7 @@ Public Sub NodeMouseDoubleClick_7d2110de(ByVal e As  Foxtable.TreeViewEventArgs)
     If e.Node.Level = 0 Then
         GlobalProperties.Tables("出入库商品_Table1").Filter = ""
     Else
-        GlobalProperties.Tables("出入库商品_Table1").Filter = "[商品类型] = '" & text & "'"
+        GlobalProperties.Tables("出入库商品_Table1").Filter = "[商品类型] = '" & Replace(text, "'", "''") & "'"
     End If
 End Sub
 #End Region

@@ -21,19 +21,19 @@ Partial Public Module UserCode
         Select Case i
             Case "供应商名称"
                 If D.Value IsNot Nothing Then
-                    sFilter = "供应商名称 = '" & D.Value & "'"
+                    sFilter = "供应商名称 = '" & Replace(D.Value, "'", "''") & "'"
                 Else
                     Tables("供应商选择_Table1").ApplyFilter = False
                 End If
             Case "联系人"
                 If D.Value IsNot Nothing Then
-                    sFilter = "联系人 = '" & D.Value & "'"
+                    sFilter = "联系人 = '" & Replace(D.Value, "'", "''") & "'"
                 Else
                     Tables("供应商选择_Table1").ApplyFilter = False
                 End If
             Case "手机号"
                 If D.Value IsNot Nothing Then
-                    sFilter = "手机号 = '" & D.Value & "'"
+                    sFilter = "手机号 = '" & Replace(D.Value, "'", "''") & "'"
                 Else
                     Tables("供应商选择_Table1").ApplyFilter = False
                 End If
@@ -68,7 +68,7 @@ Partial Public Module UserCode
     ''' Closing is refused while the current product row has unsaved changes.
     ''' </summary>
     Public Sub BeforeClose_ba01ff8c(ByVal e As Foxtable.FormEventArgs)
-        If Tables("商品资料").Current.DataRow.RowState <> Foxtable.DataRowState.Unchanged Then e.Cancel = True
+        If Tables("商品资料").Current IsNot Nothing AndAlso Tables("商品资料").Current.DataRow.RowState <> Foxtable.DataRowState.Unchanged Then e.Cancel = True
     End Sub
 
     ''' <summary>

@@ -326,43 +326,43 @@ Partial Public Module UserCode
         Select Case str1
             Case "客户名称"
                 If ta.Value IsNot Nothing Then
-                    ftr = "客户名称 = " & "'" & ta.Value & "'"
+                    ftr = "客户名称 = " & "'" & Replace(ta.Value, "'", "''") & "'"
                 Else
                     Tables("客户基本资料").ApplyFilter = False
                 End If
             Case "联系电话"
                 If ta.Value IsNot Nothing Then
-                    ftr = "联系电话 = " & "'" & ta.Value & "'"
+                    ftr = "联系电话 = " & "'" & Replace(ta.Value, "'", "''") & "'"
                 Else
                     Tables("客户基本资料").ApplyFilter = False
                 End If
             Case "所属区域"
                 If ta.Value IsNot Nothing Then
-                    ftr = "所属区域 = " & "'" & ta.Value & "'"
+                    ftr = "所属区域 = " & "'" & Replace(ta.Value, "'", "''") & "'"
                 Else
                     Tables("客户基本资料").ApplyFilter = False
                 End If
             Case "客户类型"
                 If ta.Value IsNot Nothing Then
-                    ftr = "客户类型 = " & "'" & ta.Value & "'"
+                    ftr = "客户类型 = " & "'" & Replace(ta.Value, "'", "''") & "'"
                 Else
                     Tables("客户基本资料").ApplyFilter = False
                 End If
             Case "客户阶段"
                 If ta.Value IsNot Nothing Then
-                    ftr = "客户阶段 = " & "'" & ta.Value & "'"
+                    ftr = "客户阶段 = " & "'" & Replace(ta.Value, "'", "''") & "'"
                 Else
                     Tables("客户基本资料").ApplyFilter = False
                 End If
             Case "客户来源"
                 If ta.Value IsNot Nothing Then
-                    ftr = "客户来源 = " & "'" & ta.Value & "'"
+                    ftr = "客户来源 = " & "'" & Replace(ta.Value, "'", "''") & "'"
                 Else
                     Tables("客户基本资料").ApplyFilter = False
                 End If
             Case "折扣等级"
                 If ta.Value IsNot Nothing Then
-                    ftr = "折扣等级 = " & "'" & ta.Value & "'"
+                    ftr = "折扣等级 = " & "'" & Replace(ta.Value, "'", "''") & "'"
                 Else
                     Tables("客户基本资料").ApplyFilter = False
                 End If

@@ -94,25 +94,25 @@ Sub Click_25b0424a(ByVal e As Foxtable.ControlEventArgs)
     Select Case strKey
         Case "姓名"
             If txtKey.Value IsNot Nothing Then
-                FilterText = "姓名 = '" & txtKey.Value & "'"
+                FilterText = "姓名 = '" & Replace(txtKey.Value, "'", "''") & "'"
             Else
                 Tables("员工信息").ApplyFilter = False
             End If
         Case "学历"
             If txtKey.Value IsNot Nothing Then
-                FilterText = "学历 = '" & txtKey.Value & "'"
+                FilterText = "学历 = '" & Replace(txtKey.Value, "'", "''") & "'"
             Else
                 Tables("员工信息").ApplyFilter = False
             End If
         Case "所属区域"
             If txtKey.Value IsNot Nothing Then
-                FilterText = "所属区域 = '" & txtKey.Value & "'"
+                FilterText = "所属区域 = '" & Replace(txtKey.Value, "'", "''") & "'"
             Else
                 Tables("员工信息").ApplyFilter = False
             End If
         Case "身份证号"
             If txtKey.Value IsNot Nothing Then
-                FilterText = "身份证号 = '" & txtKey.Value & "'"
+                FilterText = "身份证号 = '" & Replace(txtKey.Value, "'", "''") & "'"
             Else
                 Tables("员工信息").ApplyFilter = False
             End If

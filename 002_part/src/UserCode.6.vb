@@ -15,32 +15,32 @@ Partial Public Module UserCode
         Select Case form
             Case "商品编号"
                 If textbox1.Value IsNot Nothing Then
-                    filter = "商品编号 = '" & textbox1.Value & "'"
+                    filter = "商品编号 = '" & Replace(textbox1.Value, "'", "''") & "'"
                 Else
                     GlobalProperties.Tables("商品资料").ApplyFilter = False
                 End If
             Case "商品名称"
                 If textbox1.Value IsNot Nothing Then
-                    filter = "商品名称 = '" & textbox1.Value & "'"
+                    filter = "商品名称 = '" & Replace(textbox1.Value, "'", "''") & "'"
                 Else
                     GlobalProperties.Tables("商品资料").ApplyFilter = False
                 End If
 
             Case "所属仓库"
                 If textbox1.Value IsNot Nothing Then
-                    filter = "仓库ID = '" & textbox1.Value & "'"
+                    filter = "仓库ID = '" & Replace(textbox1.Value, "'", "''") & "'"
                 Else
                     GlobalProperties.Tables("商品资料").ApplyFilter = False
                 End If
             Case "条形码"
                 If textbox1.Value IsNot Nothing Then
-                    filter = "条形码 = '" & textbox1.Value & "'"
+                    filter = "条形码 = '" & Replace(textbox1.Value, "'", "''") & "'"
                 Else
                     GlobalProperties.Tables("商品资料").ApplyFilter = False
                 End If
             Case "拼音码"
                 If textbox1.Value IsNot Nothing Then
-                    filter = "拼音码 = '" & textbox1.Value & "'"
+                    filter = "拼音码 = '" & Replace(textbox1.Value, "'", "''") & "'"
                 Else
                     GlobalProperties.Tables("商品资料").ApplyFilter = False
                 End If
@@ -326,10 +326,11 @@ Partial Public Module UserCode
             Dim dt As Table = GlobalProperties.Tables("客户跟进_Table4")
             Dim dt1 As Table = GlobalProperties.Tables("客户跟进_Table1")
             If dt1.Current Is Nothing Then
-                ' CStr(False) gives "False", which hides all follow-up records and contacts until
-                ' a customer is current.
+                ' CStr(False) gives "False", which hides all follow-up records, contacts and
+                ' orders until a customer is current.
                 .Filter = CStr(False)
                 dtr.Filter = CStr(False)
+                dt.Filter = CStr(False)
             Else
                 .Filter = "客户ID = " & dt1.Current("客户ID")
                 dtr.Filter = "客户ID = " & dt1.Current("客户ID")

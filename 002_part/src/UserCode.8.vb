@@ -119,43 +119,43 @@ Partial Public Module UserCode
                     Case "客户名称"
                         ' An empty box clears the filter instead of filtering on a blank value.
                         If valu.Value IsNot Nothing Then
-                            temp = "客户名称 = '" & valu.Value & "'"
+                            temp = "客户名称 = '" & Replace(valu.Value, "'", "''") & "'"
                         Else
                             Tables("客户选择_Table1").ApplyFilter = False
                         End If
                     Case "联系电话"
                         If valu.Value IsNot Nothing Then
-                            temp = "联系电话 = '" & valu.Value & "'"
+                            temp = "联系电话 = '" & Replace(valu.Value, "'", "''") & "'"
                         Else
                             Tables("客户选择_Table1").ApplyFilter = False
                         End If
                     Case "所属区域"
                         If valu.Value IsNot Nothing Then
-                            temp = "所属区域 = '" & valu.Value & "'"
+                            temp = "所属区域 = '" & Replace(valu.Value, "'", "''") & "'"
                         Else
                             Tables("客户选择_Table1").ApplyFilter = False
                         End If
                     Case "客户类型"
                         If valu.Value IsNot Nothing Then
-                            temp = "客户类型 = '" & valu.Value & "'"
+                            temp = "客户类型 = '" & Replace(valu.Value, "'", "''") & "'"
                         Else
                             Tables("客户选择_Table1").ApplyFilter = False
                         End If
                     Case "客户阶段"
                         If valu.Value IsNot Nothing Then
-                            temp = "客户阶段 = '" & valu.Value & "'"
+                            temp = "客户阶段 = '" & Replace(valu.Value, "'", "''") & "'"
                         Else
                             Tables("客户选择_Table1").ApplyFilter = False
                         End If
                     Case "客户来源"
                          If valu.Value IsNot Nothing Then
-                            temp = "客户来源 = '" & valu.Value & "'"
+                            temp = "客户来源 = '" & Replace(valu.Value, "'", "''") & "'"
                         Else
                             Tables("客户选择_Table1").ApplyFilter = False
                         End If
                     Case "折扣等级"
                          If valu.Value IsNot Nothing Then
-                            temp = "折扣等级 = '" & valu.Value & "'"
+                            temp = "折扣等级 = '" & Replace(valu.Value, "'", "''") & "'"
                         Else
                             Tables("客户选择_Table1").ApplyFilter = False
                         End If

@@ -22,49 +22,49 @@ Partial Public Module UserCode
         Select Case lx
             Case "客户名称"
                 If tj.Value IsNot Nothing Then
-                    str = "客户名称 = '" & tj.Value & "'"
+                    str = "客户名称 = '" & Replace(tj.Value, "'", "''") & "'"
                 Else
                     Tables("客户基本资料").ApplyFilter = False
                 End If
             Case "联系电话"
                 If tj.Value IsNot Nothing Then
-                    str = "联系电话 = '" & tj.Value & "'"
+                    str = "联系电话 = '" & Replace(tj.Value, "'", "''") & "'"
                 Else
                     Tables("客户基本资料").ApplyFilter = False
                 End If
             Case "所属区域"
                 If tj.Value IsNot Nothing Then
-                    str = "所属区域 = '" & tj.Value & "'"
+                    str = "所属区域 = '" & Replace(tj.Value, "'", "''") & "'"
                 Else
                     Tables("客户基本资料").ApplyFilter = False
                 End If
             Case "客户类型"
                 If tj.Value IsNot Nothing Then
-                    str = "客户类型 = '" & tj.Value & "'"
+                    str = "客户类型 = '" & Replace(tj.Value, "'", "''") & "'"
                 Else
                     Tables("客户基本资料").ApplyFilter = False
                 End If
             Case "客户阶段"
                 If tj.Value IsNot Nothing Then
-                    str = "客户阶段 = '" & tj.Value & "'"
+                    str = "客户阶段 = '" & Replace(tj.Value, "'", "''") & "'"
                 Else
                     Tables("客户基本资料").ApplyFilter = False
                 End If
             Case "客户来源"
                 If tj.Value IsNot Nothing Then
-                    str = "客户来源 = '" & tj.Value & "'"
+                    str = "客户来源 = '" & Replace(tj.Value, "'", "''") & "'"
                 Else
                     Tables("客户基本资料").ApplyFilter = False
                 End If
             Case "折扣等级"
                 If tj.Value IsNot Nothing Then
-                    str = "折扣等级 = '" & tj.Value & "'"
+                    str = "折扣等级 = '" & Replace(tj.Value, "'", "''") & "'"
                 Else
                     Tables("客户基本资料").ApplyFilter = False
                 End If
             Case "客户分类"
                 If tj.Value IsNot Nothing Then
-                    str = "客户分类 = '" & tj.Value & "'"
+                    str = "客户分类 = '" & Replace(tj.Value, "'", "''") & "'"
                 Else
                     Tables("客户基本资料").ApplyFilter = False
                 End If

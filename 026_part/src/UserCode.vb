@@ -12,6 +12,7 @@ Public Module UserCode
             If dt1.Current Is Nothing Then
                 Tables("跟单记录").Filter = False
                 Tables("相关联系人").Filter = False
+                Tables("客户跟进_Table4").Filter = False
             Else
                 Tables("跟单记录").Filter = "客户ID = " & dt1.Current("客户ID")
                 Tables("相关联系人").Filter = "客户ID = " & dt1.Current("客户ID")
