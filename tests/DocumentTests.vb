@@ -223,6 +223,20 @@ Public Class DocumentTests
         Assert.False(Forms(form).Controls("Button8").Enabled)
     End Sub
 
+    ' A line edited in the detail statistics, the order form closed, leaves the current order's total.
+    <Theory>
+    <InlineData("Click_3147c5f1", "入库单信息", "入库单号", "实付总金额", "入库单明细", "采购单ID")>
+    <InlineData("Click_ff921837", "出库单信息", "出库单号", "实收总金额", "出库单明细", "出库单号")>
+    Public Sub LineEditedInDetailStatisticsKeepsOrderTotal(nav As String, table As String, num As String, total As String, lines As String, link As String)
+        OpenProject()
+        AddRow(lines, link, 1, "单价", 2.5, "数量", 1)
+        AddRow(table, num, 1, total, 2.5)
+        Host.Raise(nav)
+        MainTable.Current("数量") = 4
+        Assert.Equal(10.0, MainTable.Current("总金额"))
+        Assert.Equal(2.5, Tables(table).Current(total))
+    End Sub
+
     ' 新增 inside the document form: a new dated document numbered after the last one, no lines
     ' shown yet, buttons for editing.
     <Theory>

@@ -24,7 +24,7 @@ Public Module UserCode
                 出库单信息 = GlobalProperties.DataTables("出库单信息").Find("出库单号 = " & 出库单号, "", 0)
                 ' Example: unit price 2.5 and quantity 4 give 10.
                 Row("总金额") = Row("单价") * Row("数量")
-                GlobalProperties.Forms("出库单管理").Controls("TextBox7").value = GlobalProperties.Forms("出库单管理").Controls("TextBox6").value
+                If GlobalProperties.Forms("出库单管理").Opened Then GlobalProperties.Forms("出库单管理").Controls("TextBox7").value = GlobalProperties.Forms("出库单管理").Controls("TextBox6").value
         End Select
 
     End Sub

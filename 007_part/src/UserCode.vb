@@ -15,7 +15,7 @@ Public Module UserCode
                 主表行 = GlobalProperties.DataTables("入库单信息").Find("入库单号 = " & 采购单号, "", 0)
                 ' For example, 单价 2.5 and 数量 4 give 总金额 10.
                 Dr("总金额") = Dr("单价") * Dr("数量")
-                Forms("入库单管理").Controls("TextBox7").value = Forms("入库单管理").Controls("TextBox6").value
+                If Forms("入库单管理").Opened Then Forms("入库单管理").Controls("TextBox7").value = Forms("入库单管理").Controls("TextBox6").value
         End Select
     End Sub
 End Module
