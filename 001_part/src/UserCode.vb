@@ -18,10 +18,6 @@ Public Module UserCode
             ' Writing 总金额 below fires this event again, but that column is outside these cases, so
             ' it does not loop.
             Case "数量", "单价"
-                Dim 出库单号 As Integer
-                Dim 出库单信息 As DataRow
-                出库单号 = CInt(Row("出库单号"))
-                出库单信息 = GlobalProperties.DataTables("出库单信息").Find("出库单号 = " & 出库单号, "", 0)
                 ' Example: unit price 2.5 and quantity 4 give 10.
                 Row("总金额") = Row("单价") * Row("数量")
                 If GlobalProperties.Forms("出库单管理").Opened Then GlobalProperties.Forms("出库单管理").Controls("TextBox7").value = GlobalProperties.Forms("出库单管理").Controls("TextBox6").value
