@@ -10,9 +10,6 @@ Public Module UserCode
         ' Setting 总金额 below re-fires this event, but no case matches it, so nothing loops.
         Select Case e.DataCol.Name
             Case "数量", "单价"
-                Dim 采购单号 As Integer = Dr("采购单ID")
-                Dim 主表行 As DataRow    '主表里的属性行 
-                主表行 = GlobalProperties.DataTables("入库单信息").Find("入库单号 = " & 采购单号, "", 0)
                 ' For example, 单价 2.5 and 数量 4 give 总金额 10.
                 Dr("总金额") = Dr("单价") * Dr("数量")
                 If Forms("入库单管理").Opened Then Forms("入库单管理").Controls("TextBox7").value = Forms("入库单管理").Controls("TextBox6").value
