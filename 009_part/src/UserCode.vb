@@ -5,12 +5,10 @@ Public Module UserCode
 
     Public Sub DataColChanged(ByVal e As Foxtable.DataColEventArgs)
         Dim dr As Foxtable.DataRow = e.DataRow
-        Dim DH As Integer
         Select Case e.DataCol.Name
             ' Only these columns trigger a recompute; writing 总金额 re-fires this event but matches
             ' neither.
             Case "数量", "进价"
-                DH = dr("调拨单号")
                 dr("总金额") = dr("进价") * dr("数量")
         End Select
     End Sub
