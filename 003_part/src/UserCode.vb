@@ -11,16 +11,16 @@ Public Module UserCode
 #Region "代码编辑器"
 
     Public Sub DoubleClick(ByVal e As Foxtable.RowColEventArgs)
-        Dim A As Row = Tables("商品拆分").Current
-        Dim TitleName() As String = {"商品编号", "商品名称", "颜色", "规格", "单位", "最新进价"}
-        ' Pairs with TitleName by index, so keep both in step; 最新进价 fills 单价.
-        Dim TitleName2() As String = {"商品编号", "商品名称", "颜色", "规格", "单位", "单价"}
-        For i As Integer = 0 To TitleName.Length - 1
-            A(TitleName2(i)) = Tables("被拆分商品_Table1").Current(TitleName(i))
+        Dim header As Row = Tables("商品拆分").Current
+        Dim source() As String = {"商品编号", "商品名称", "颜色", "规格", "单位", "最新进价"}
+        ' Pairs with source by index, so keep both in step; 最新进价 fills 单价.
+        Dim target() As String = {"商品编号", "商品名称", "颜色", "规格", "单位", "单价"}
+        For i As Integer = 0 To source.Length - 1
+            header(target(i)) = Tables("被拆分商品_Table1").Current(source(i))
         Next
-        Dim SS As String
-        SS = Forms("拆分管理").Controls("TextBox1").value
-        A("拆分单号") = SS
+        Dim splitNo As String
+        splitNo = Forms("拆分管理").Controls("TextBox1").value
+        header("拆分单号") = splitNo
         ' Closed only after copying, since the picker's current row is read above.
         Forms("被拆分商品").Close()
     End Sub
