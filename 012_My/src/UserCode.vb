@@ -9,23 +9,23 @@ Public Module UserCode
         '双击事件
         '参数e提供事件的事件数据和方法
 
-        Dim formColName4Table As String()     '窗体列对应于源表的列
-        formColName4Table = {"商品编号", "商品名称", "颜色", "规格", "单位", "最新进价"}
+        Dim source As String()     '窗体列对应于源表的列
+        source = {"商品编号", "商品名称", "颜色", "规格", "单位", "最新进价"}
 
-        Dim FormColName4Table1 As String() '窗体列对应于明细表的列
-        FormColName4Table1 = {"货品编号", "货品名称", "颜色", "规格", "单位", "单价"}
+        Dim target As String() '窗体列对应于明细表的列
+        target = {"货品编号", "货品名称", "颜色", "规格", "单位", "单价"}
 
         Dim NewRow As Foxtable.DataRow '用于添加明细表记录  
 
 
         NewRow = GlobalProperties.DataTables("出库单明细").AddNew(1)
-        Dim lRow As Foxtable.Row = GlobalProperties.Tables("出库单信息").Current
+        Dim header As Foxtable.Row = GlobalProperties.Tables("出库单信息").Current
 
-        ' Columns pair by index, so FormColName4Table1 must keep the same order and at least the
-        ' same length as formColName4Table.
-        For i As Integer = 0 To formColName4Table.Length - 1
+        ' Columns pair by index, so target must keep the same order and at least the
+        ' same length as source.
+        For i As Integer = 0 To source.Length - 1
 
-            NewRow(FormColName4Table1(i)) = GlobalProperties.Tables("出库商品_Table1").Current(formColName4Table(i))
+            NewRow(target(i)) = GlobalProperties.Tables("出库商品_Table1").Current(source(i))
         Next
 
         Dim num As String = GlobalProperties.Forms("出库单管理").Controls("TextBox1").value
@@ -33,7 +33,7 @@ Public Module UserCode
         NewRow("出库单号") = num
         ' The received total is copied from the order form's TextBox6, not summed from the detail
         ' rows.
-        lRow("实收总金额") = GlobalProperties.Forms("出库单管理").Controls("TextBox6").value
+        header("实收总金额") = GlobalProperties.Forms("出库单管理").Controls("TextBox6").value
 
         '关闭窗体
         GlobalProperties.Forms("出库商品").Close()
