@@ -109,10 +109,10 @@ Public Module UserCode
 				If Not dr.IsNull("用户") Then
 					' The user cell is split on commas without trimming, so a space after a comma
 					' stops that entry matching.
-					For Each group As String In dr("用户").Split(",")
+					For Each entry As String In dr("用户").Split(",")
 						' An entry may name a group or a single user; Option Compare Text makes
 						' this case-insensitive.
-						If group = GlobalProperties.User.Group OrElse group = GlobalProperties.User.Name Then
+						If entry = GlobalProperties.User.Group OrElse entry = GlobalProperties.User.Name Then
 							' Rows without a sub-module change the module control's Enabled; rows
 							' with one change the sub-module's Visible.
 							If dr.IsNull("子模块") Then
