@@ -14,14 +14,8 @@ Partial Public Module UserCode
         Foxtable.GlobalProperties.Forms("出库单信息").Open(Integer.MaxValue, Integer.MaxValue)
         ' 出库单信息 is made the main table so the filter below applies to that grid.
         Foxtable.GlobalProperties.MainTable = Foxtable.GlobalProperties.Tables("出库单信息")
-        Dim s As String
-        Dim defaultvalue As Boolean = False
-        ' This builds "是否审核 = False", so the list shows only unapproved orders. s is never empty
-        ' here, so the filter is always set.
-        s = "是否审核 = " & defaultvalue
-        If s > "" Then
-            Foxtable.GlobalProperties.Tables("出库单信息").Filter = s
-        End If
+        ' The list shows only unapproved orders.
+        Foxtable.GlobalProperties.Tables("出库单信息").Filter = "是否审核 = False"
     End Sub
 
     Public Sub Click_00c871d3(ByVal e As Foxtable.ControlEventArgs) '保存转账-Click
