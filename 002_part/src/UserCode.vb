@@ -35,21 +35,19 @@ Partial Public Module UserCode
 
         '计算数据，保存数据到数据表
         Dim num As Double = e.Form.Controls("TextBox1").value    '金额
-        Dim account1, account2 As String      '账户1（转入账户），账户2（转出账户）
-        account1 = e.Form.Controls("ComboBox2").value    '账户1（转入账户）
-        account2 = e.Form.Controls("ComboBox1").value    '账户2（转出账户）
+        Dim toAccount, fromAccount As String      '转入账户，转出账户
+        toAccount = e.Form.Controls("ComboBox2").value    '转入账户
+        fromAccount = e.Form.Controls("ComboBox1").value    '转出账户
 
-        Dim row1 As Foxtable.DataRow, row2 As Foxtable.DataRow
+        Dim fromRow As Foxtable.DataRow, toRow As Foxtable.DataRow
 
-        ' The names are swapped against the variables: row2 is the receiving account (ComboBox2)
-        ' and row1 the paying account (ComboBox1).
-        row2 = GlobalProperties.DataTables("银行账户信息").Find("[名称] = '" & account1 & "'", "", 0)
-        row1 = GlobalProperties.DataTables("银行账户信息").Find("[名称] = '" & account2 & "'", "", 0)
+        toRow = GlobalProperties.DataTables("银行账户信息").Find("[名称] = '" & toAccount & "'", "", 0)
+        fromRow = GlobalProperties.DataTables("银行账户信息").Find("[名称] = '" & fromAccount & "'", "", 0)
         ' The amount comes from TextBox1, not from the 金额 column checked above. For example, with
         ' a paying balance of 1000, a receiving balance of 500 and num 200, they become 800 and
         ' 700.
-        row1("金额") = row1("金额") - num
-        row2("金额") = row2("金额") + num
+        fromRow("金额") = fromRow("金额") - num
+        toRow("金额") = toRow("金额") + num
         ' The row is saved before being locked, so the stored transfer can no longer be edited
         ' from the grid.
         GlobalProperties.Tables("转账信息").Current.Save()
@@ -60,13 +58,13 @@ Partial Public Module UserCode
     Public Sub Click_02d68236(ByVal e As Foxtable.ControlEventArgs) '商品分类-删除按钮-Click
         'TreeView控件名：TreeView1
         '使用此对象可直接访问控件
-        Dim Control = CType(e.Form.Controls("TreeView1"), Foxtable.WinForm.TreeView)
+        Dim tree = CType(e.Form.Controls("TreeView1"), Foxtable.WinForm.TreeView)
         ' Nothing is deleted when no node is selected. Focus returns to the tree either way.
-        Dim Selected = Control.SelectedNode
+        Dim Selected = tree.SelectedNode
         If Not Selected Is Nothing Then
             Selected.Delete()
         End If
-        Control.Select()
+        tree.Select()
     End Sub
 
     Public Sub Click_0313db2b(ByVal e As Foxtable.ControlEventArgs) '资金管理-添加账户按钮-Click
@@ -333,13 +331,13 @@ Partial Public Module UserCode
         Book.Build()              '生成Excel文件
         Book.Save(ReportPath)    '保存Excel文件
         '预览报表
-        Dim xls As New Microsoft.Office.Interop.Excel.Application()
-        Dim book1 As Microsoft.Office.Interop.Excel.Workbook = xls.Workbooks.Open(ReportPath)
+        Dim ExcelApp As New Microsoft.Office.Interop.Excel.Application()
+        Dim book1 As Microsoft.Office.Interop.Excel.Workbook = ExcelApp.Workbooks.Open(ReportPath)
         Dim sheet As Microsoft.Office.Interop.Excel.Worksheet = book1.Worksheets(1)
-        xls.Visible = True
+        ExcelApp.Visible = True
         sheet.PrintPreview()
         ' PrintPreview waits until the preview is closed, so Excel quits only after that.
-        xls.Quit()
+        ExcelApp.Quit()
     End Sub
 
     Public Sub Click_0d49bc26(ByVal e As Foxtable.ControlEventArgs) '添加出库按钮-Click
