@@ -27,14 +27,14 @@ Partial Public Module UserCode
                 Dim nid As Integer = e.Form.Controls("TextBox5").value
                 ' Each receipt line adds its quantity to the matching product in this receipt's
                 ' warehouse. Lines with no such product are skipped without a message.
-                Dim structurerows As List(Of Foxtable.DataRow) = DataTables("入库单明细").Select("采购单ID =" & nid)
-                If structurerows.Count > 0 Then
-                    For Each structureRow As Foxtable.DataRow In structurerows
-                        Dim structureRow1 As Foxtable.DataRow = DataTables("商品资料").Find("[仓库ID]  = '" & .Item("仓库ID") & "'" & "And [商品编号] = '" & structureRow.Item("货品编号") & "'")
-                        If structureRow1 Is Nothing = False Then
+                Dim detailRows As List(Of Foxtable.DataRow) = DataTables("入库单明细").Select("采购单ID =" & nid)
+                If detailRows.Count > 0 Then
+                    For Each detailRow As Foxtable.DataRow In detailRows
+                        Dim productRow As Foxtable.DataRow = DataTables("商品资料").Find("[仓库ID]  = '" & .Item("仓库ID") & "'" & "And [商品编号] = '" & detailRow.Item("货品编号") & "'")
+                        If productRow Is Nothing = False Then
                             ' Example: stock 10 plus a received quantity of 5 gives 15. Running
                             ' this again for the same receipt would add the 5 a second time.
-                            structureRow1.Item("库存数量") += structureRow.Item("数量")
+                            productRow.Item("库存数量") += detailRow.Item("数量")
                         End If
                     Next
                 End If
@@ -186,15 +186,14 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub AfterLoad_1ab18dfd(ByVal e As Foxtable.FormEventArgs)
-        Dim dt0 As Table = Tables("出库单信息_Table2")
-        Dim Table2 As Table = Tables("出库单信息")
-        If Table2.Current Is Nothing Then
-            dt0.Filter = False
+        Dim detailTable As Table = Tables("出库单信息_Table2")
+        Dim orderTable As Table = Tables("出库单信息")
+        If orderTable.Current Is Nothing Then
+            detailTable.Filter = False
         Else
             ' The order number is joined without quotes, so it is compared as a number.
-            dt0.Filter = "出库单号 = " & Table2.Current.Item("出库单号")
+            detailTable.Filter = "出库单号 = " & orderTable.Current.Item("出库单号")
         End If
-        Table2 = Nothing
         Tables("出库单信息_Table2").AllowEdit = False
     End Sub
 
@@ -250,9 +249,8 @@ Partial Public Module UserCode
     Public Sub Click_1c1aa10f(ByVal e As Foxtable.ControlEventArgs)
         Dim dncode As String = e.Form.Controls("TextBox1").value
         ' A stock count needs at least one detail row before it can be saved.
-        Dim drtable As Foxtable.DataRow = DataTables("盘点明细").Find("盘点单号 = " & dncode, "", 0)
-        Dim edrow As Foxtable.Row = Tables("库存盘点").Current
-        If drtable Is Nothing = False Then
+        Dim dr As Foxtable.DataRow = DataTables("盘点明细").Find("盘点单号 = " & dncode, "", 0)
+        If dr Is Nothing = False Then
             ' The header row is saved before the detail table, then locked against further edits.
             Tables("库存盘点").Current.Save()
             DataTables("盘点明细").Save()
@@ -460,14 +458,14 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub NodeMouseDoubleClick_24395e27(ByVal e As Foxtable.TreeViewEventArgs)
-        Dim WareHouseName As String = Forms("整合管理").Controls("ComboBox1").value
+        Dim WareHouseID As String = Forms("整合管理").Controls("ComboBox1").value
         Dim PtypeName As String = e.Node.Text
         If e.Node.Level = 0 Then
             ' The root shows everything in the chosen warehouse. Other nodes also filter by their
             ' text as the product type.
-            Tables("整合商品_Table1").Filter = "[仓库ID] = '" & WareHouseName & "'"
+            Tables("整合商品_Table1").Filter = "[仓库ID] = '" & WareHouseID & "'"
         Else
-            Tables("整合商品_Table1").Filter = "[商品类型] = '" & PtypeName & "' And [仓库ID] = '" & WareHouseName & "'"
+            Tables("整合商品_Table1").Filter = "[商品类型] = '" & PtypeName & "' And [仓库ID] = '" & WareHouseID & "'"
         End If
 
     End Sub
@@ -478,14 +476,13 @@ Partial Public Module UserCode
 
 
     Public Sub AfterLoad_24926c5f(ByVal e As Foxtable.FormEventArgs)
-        Dim dt0 As Table = Tables("商品报溢_Table2")
-        Dim Table2 As Table = Tables("商品报溢")
-        If Table2.Current Is Nothing Then
-            dt0.Filter = False
+        Dim detailTable As Table = Tables("商品报溢_Table2")
+        Dim reportTable As Table = Tables("商品报溢")
+        If reportTable.Current Is Nothing Then
+            detailTable.Filter = False
         Else
-            dt0.Filter = "报溢单号 = " & Table2.Current.Item("报溢单号")
+            detailTable.Filter = "报溢单号 = " & reportTable.Current.Item("报溢单号")
         End If
-        Table2 = Nothing
         Tables("商品报溢_Table2").AllowEdit = False
     End Sub
 
