@@ -72,7 +72,7 @@ Sub NodeMouseDoubleClick_25926840(ByVal e As Foxtable.TreeViewEventArgs)
     Dim strWarehouse As String
     Dim strGoods As String
     strWarehouse = Forms("整合管理").Controls("ComboBox1").value
-    strGoods = CType(e.Node, CustomTreeNodeProperty).Text
+    strGoods = e.Node.Text
     ' A root node filters by warehouse only. A child node also matches the product type taken from
     ' the node text.
     If e.Node.Level = 0 Then
@@ -117,7 +117,6 @@ Sub Click_25b0424a(ByVal e As Foxtable.ControlEventArgs)
                 Tables("员工信息").ApplyFilter = False
             End If
     End Select
-    txtKey = Nothing
 
     '如果有查找条件,设置筛选条件
     If FilterText > "" Then
@@ -204,7 +203,6 @@ Sub Click_25c8b84d(ByVal e As Foxtable.ControlEventArgs)
                 Tables("商品资料").ApplyFilter = False
             End If
     End Select
-    txtKey = Nothing
 
     '如果有查找条件,设置筛选条件
     If FilterText > "" Then
@@ -302,7 +300,6 @@ Sub Click_282f3dbf(ByVal e As Foxtable.ControlEventArgs)
                 Tables("商品整合").ApplyFilter = False
             End If
     End Select
-    txtKey = Nothing
 
     '如果有查找条件,设置筛选条件
     If FilterText > "" Then
@@ -415,7 +412,6 @@ Sub Click_2be0951b(ByVal e As Foxtable.ControlEventArgs)
                 Tables("入库单信息").ApplyFilter = False
             End If
     End Select
-    txtKey = Nothing
 
     '如果有查找条件,设置筛选条件
     If FilterText > "" Then
