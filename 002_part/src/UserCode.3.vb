@@ -44,7 +44,7 @@ End Sub
 Sub Click_250c0f86(ByVal e As Foxtable.ControlEventArgs)
     Dim strWareHouseID As String = e.Form.Controls("ComboBox6").value '仓库ID
     Dim strTotalStock As String = e.Form.Controls("NumericComboBox3").value '库存数量
-    Dim rsy3 As Row = Tables("商品资料").Current
+    Dim r As Row = Tables("商品资料").Current
     If Tables("商品资料").Current.IsNull("商品编号") Then
         MessageBox.Show("商品编号不能为空!")
     ElseIf Tables("商品资料").Current.IsNull("商品类型") Then
@@ -55,8 +55,8 @@ Sub Click_250c0f86(ByVal e As Foxtable.ControlEventArgs)
         MessageBox.Show("存放仓库不能为空!")
     Else
         '动态保存单元格的值
-        rsy3("仓库ID") = strWareHouseID
-        rsy3("库存数量") = strTotalStock
+        r("仓库ID") = strWareHouseID
+        r("库存数量") = strTotalStock
         ' The row is saved and then locked, and it stays locked until code unlocks it.
         Tables("商品资料").Current.Save()
         Tables("商品资料").Current.Locked = True
@@ -150,8 +150,8 @@ Sub Click_25bd0ef5(ByVal e As Foxtable.ControlEventArgs)
             Dim strBankName As String = e.Form.Controls("ComboBox3").value
             ' The bank account is picked by exact name match on the ComboBox3 text, and the first
             ' matching row takes the same payment amount off its balance.
-            Dim rsy As Foxtable.DataRow = DataTables("银行账户信息").Find("[名称] = '" & strBankName & "'", "", 0)
-            rsy("金额") = rsy("金额") - row2("付款金额")
+            Dim bankRow As Foxtable.DataRow = DataTables("银行账户信息").Find("[名称] = '" & strBankName & "'", "", 0)
+            bankRow("金额") = bankRow("金额") - row2("付款金额")
             ' The receipt, payment and bank table are saved one after another, and the form closes
             ' only after all three saves.
             Tables("入库单信息").Current.Save()
@@ -214,11 +214,11 @@ End Sub
 ''' 按钮单击,用Sub关键字声明过程
 ''' </summary>
 Sub Click_26604627(ByVal e As Foxtable.ControlEventArgs)
-    Dim rsy As Row
-    rsy = Tables("商品报溢").Current
+    Dim r As Row
+    r = Tables("商品报溢").Current
     ' AndAlso stops the audit flag from being read when the table has no rows. Only unaudited
     ' surplus reports are deleted.
-    If Tables("商品报溢").Rows.Count > 0 AndAlso rsy("是否审核") = False Then
+    If Tables("商品报溢").Rows.Count > 0 AndAlso r("是否审核") = False Then
         ' The lock is cleared before the row is deleted.
         Tables("商品报溢").Current.Locked = False
         Tables("商品报溢").Current.Delete()
@@ -231,7 +231,7 @@ End Sub
 Sub Click_267aca41(ByVal e As Foxtable.ControlEventArgs)
     Dim strWareHouseID As String = e.Form.Controls("ComboBox6").value '仓库ID
     Dim strTotalStock As String = e.Form.Controls("NumericComboBox3").value '库存数量
-    Dim rsy3 As Row = Tables("商品资料").Current
+    Dim r As Row = Tables("商品资料").Current
     If Tables("商品资料").Current.IsNull("商品编号") Then
         MessageBox.Show("商品编号不能为空!")
     ElseIf Tables("商品资料").Current.IsNull("商品类型") Then
@@ -242,8 +242,8 @@ Sub Click_267aca41(ByVal e As Foxtable.ControlEventArgs)
         MessageBox.Show("存放仓库不能为空!")
     Else
         '动态保存单元格的值
-        rsy3("仓库ID") = strWareHouseID
-        rsy3("库存数量") = strTotalStock
+        r("仓库ID") = strWareHouseID
+        r("库存数量") = strTotalStock
         Tables("商品资料").Current.Save()
         ' Same save and lock as the edit form, but this form stays open.
         Tables("商品资料").Current.Locked = True
@@ -312,17 +312,17 @@ End Sub
 ''' </summary>
 Sub CheckedChanged_292c0a9a(ByVal e As Foxtable.ControlEventArgs)
     Dim filterText As String
-    Dim row_N As Boolean = e.Form.Controls("CheckBox1").Checked
-    Dim row_Y As Boolean = e.Form.Controls("CheckBox2").Checked
-    Dim row_D As Boolean = e.Form.Controls("CheckBox3").Checked
+    Dim isAudited As Boolean = e.Form.Controls("CheckBox1").Checked
+    Dim isSettled As Boolean = e.Form.Controls("CheckBox2").Checked
+    Dim isShipped As Boolean = e.Form.Controls("CheckBox3").Checked
     ' All three flags are always ANDed, so an unchecked box filters for False rather than ignoring
     ' the field. Example: only CheckBox1 checked gives "是否审核 = True And 是否结账 = False And 是否出库 =
     ' False".
-    filterText = "是否审核 = " & row_N
+    filterText = "是否审核 = " & isAudited
     If filterText > "" Then filterText &= " And "
-    filterText &= "是否结账 = " & row_Y
+    filterText &= "是否结账 = " & isSettled
     If filterText > "" Then filterText &= " And "
-    filterText &= "是否出库 = " & row_D
+    filterText &= "是否出库 = " & isShipped
     If filterText > "" Then
         Tables("出库单信息").Filter = filterText
     End If
@@ -343,10 +343,10 @@ End Sub
 ''' 按钮单击,用Sub关键字声明过程
 ''' </summary>
 Sub Click_29cda550(ByVal e As Foxtable.ControlEventArgs)
-    Dim T As Foxtable.WinForm.TreeView = e.Form.Controls("TreeView1")
+    Dim tree As Foxtable.WinForm.TreeView = e.Form.Controls("TreeView1")
     ' The tree must have focus before BeginEdit can edit the selected node's label.
-    T.Select
-    T.BeginEdit
+    tree.Select
+    tree.BeginEdit
 End Sub
 
 ''' <summary>
