@@ -9,9 +9,9 @@ Partial Public Module UserCode
 
     Public Sub Click_2c118dd7(ByVal e As Foxtable.ControlEventArgs) '每一窗体的每一控件的特定事件发生时运行,e.Form表示事件源窗体
         Dim StrTemp As String
-        Dim Tp As String = e.Form.Controls("ComboBox1").value
+        Dim field As String = e.Form.Controls("ComboBox1").value
         Dim K As Object = e.Form.Controls("TextBox1")
-        Select Case Tp
+        Select Case field
 
             Case "报溢单号"
                 If K.Value IsNot Nothing Then '第二个查询条件
@@ -48,7 +48,7 @@ Partial Public Module UserCode
         Dim Stemp As String
         Dim AuditState As Boolean = e.Form.Controls("CheckBox1").Checked '是否审核
         Dim checkout As Boolean = e.Form.Controls("CheckBox2").Checked '是否收款
-        Dim checkstorage As Boolean = e.Form.Controls("CheckBox3").Checked '是否出库
+        Dim shipped As Boolean = e.Form.Controls("CheckBox3").Checked '是否出库
         ' Booleans join as True or False, e.g. "是否审核 = True And 是否结账 = False And 是否出库 = False". An
         ' unchecked box therefore shows only rows where that flag is False, not rows in either
         ' state.
@@ -56,7 +56,7 @@ Partial Public Module UserCode
         If Stemp > "" Then Stemp = Stemp & " And "
         Stemp = Stemp & "是否结账 = " & checkout
         If Stemp > "" Then Stemp = Stemp & " And "
-        Stemp = Stemp & "是否出库 = " & checkstorage
+        Stemp = Stemp & "是否出库 = " & shipped
         If Stemp > "" Then GlobalProperties.Tables("出库单信息").Filter = Stemp
     End Sub
 
@@ -147,12 +147,12 @@ Partial Public Module UserCode
         PicReminder.BorderStyle = BorderStyle.None
         Dim PicStorageManaget As WinForm.PictureBox = e.Form.Controls("库存管理")
         PicStorageManaget.BorderStyle = BorderStyle.Fixed3D
-        Dim Pic3 As WinForm.PictureBox = e.Form.Controls("基础数据")
-        Pic3.BorderStyle = BorderStyle.None
-        Dim PicStorage As WinForm.PictureBox = e.Form.Controls("入库管理")
-        PicStorage.BorderStyle = BorderStyle.None
-        Dim PicInventory As WinForm.PictureBox = e.Form.Controls("出库管理")
-        PicInventory.BorderStyle = BorderStyle.None
+        Dim PicBasicData As WinForm.PictureBox = e.Form.Controls("基础数据")
+        PicBasicData.BorderStyle = BorderStyle.None
+        Dim PicInbound As WinForm.PictureBox = e.Form.Controls("入库管理")
+        PicInbound.BorderStyle = BorderStyle.None
+        Dim PicOutbound As WinForm.PictureBox = e.Form.Controls("出库管理")
+        PicOutbound.BorderStyle = BorderStyle.None
         Dim PicFinance As WinForm.PictureBox = e.Form.Controls("财务管理")
         PicFinance.BorderStyle = BorderStyle.None
         Dim PicStat As WinForm.PictureBox = e.Form.Controls("统计报表")
@@ -271,9 +271,9 @@ Partial Public Module UserCode
 
     Public Sub Click_391fd7be(ByVal e As Foxtable.ControlEventArgs) '每一窗体的每一控件的特定事件发生时运行,e.Form表示事件源窗体
         Dim StrTemp As String
-        Dim Tp As String = e.Form.Controls("ComboBox1").value
+        Dim field As String = e.Form.Controls("ComboBox1").value
         Dim K As Object = e.Form.Controls("TextBox1")
-        Select Case Tp
+        Select Case field
             Case "商品编号"
                 If K.Value IsNot Nothing Then '第二个查询条件
                     StrTemp = "商品编号 = '" & CStr(K.Value).Replace("'", "''") & "'"
@@ -356,12 +356,12 @@ Partial Public Module UserCode
         PicReminder.BorderStyle = BorderStyle.None
         Dim PicFinance As WinForm.PictureBox = e.Form.Controls("财务管理")
         PicFinance.BorderStyle = BorderStyle.Fixed3D
-        Dim Pic3 As WinForm.PictureBox = e.Form.Controls("基础数据")
-        Pic3.BorderStyle = BorderStyle.None
-        Dim PicStorage As WinForm.PictureBox = e.Form.Controls("入库管理")
-        PicStorage.BorderStyle = BorderStyle.None
-        Dim PicInventory As WinForm.PictureBox = e.Form.Controls("出库管理")
-        PicInventory.BorderStyle = BorderStyle.None
+        Dim PicBasicData As WinForm.PictureBox = e.Form.Controls("基础数据")
+        PicBasicData.BorderStyle = BorderStyle.None
+        Dim PicInbound As WinForm.PictureBox = e.Form.Controls("入库管理")
+        PicInbound.BorderStyle = BorderStyle.None
+        Dim PicOutbound As WinForm.PictureBox = e.Form.Controls("出库管理")
+        PicOutbound.BorderStyle = BorderStyle.None
         Dim PicStorageManaget As WinForm.PictureBox = e.Form.Controls("库存管理")
         PicStorageManaget.BorderStyle = BorderStyle.None
         Dim PicStat As WinForm.PictureBox = e.Form.Controls("统计报表")
