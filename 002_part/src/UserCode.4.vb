@@ -254,12 +254,9 @@ Partial Public Module UserCode
 
         GlobalProperties.Forms("库存盘点").Open()
         GlobalProperties.MainTable = GlobalProperties.Tables("库存盘点")
-        Dim State As Boolean = False
-        Dim Stemp As String
 
         ' Only records with 是否盘点 False are shown when the form opens.
-        Stemp = "是否盘点 = " & State
-        If Stemp > "" Then GlobalProperties.Tables("库存盘点").Filter = Stemp
+        GlobalProperties.Tables("库存盘点").Filter = "是否盘点 = False"
     End Sub
 
     Public Sub CheckedChanged_383c6d38(ByVal e As Foxtable.ControlEventArgs) '每一窗体的每一控件的特定事件发生时运行,e.Form表示事件源窗体
