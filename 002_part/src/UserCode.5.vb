@@ -184,10 +184,10 @@ Partial Public Module UserCode
             tv.Load(FilePath)
         End If
 
-        Dim cc As String = GlobalProperties.Forms("报溢管理").Controls("ComboBox1").value
+        Dim warehouseId As String = GlobalProperties.Forms("报溢管理").Controls("ComboBox1").value
         ' Only goods of the warehouse in ComboBox1 are shown. Quotes are doubled as in the list
         ' filters.
-        GlobalProperties.Tables("报溢商品_Table1").Filter = "仓库ID = '" & Replace(cc, "'", "''") & "'"
+        GlobalProperties.Tables("报溢商品_Table1").Filter = "仓库ID = '" & Replace(warehouseId, "'", "''") & "'"
 
     End Sub
 
@@ -201,23 +201,23 @@ Partial Public Module UserCode
 
         If GlobalProperties.User.IsRole("确认出库") Then
 
-            Dim st As Row = GlobalProperties.Tables("出库单信息").Current
+            Dim orderRow As Row = GlobalProperties.Tables("出库单信息").Current
             ' The order is flagged as shipped and the button is disabled before stock is deducted,
             ' so the same order cannot be deducted a second time from this form.
-            st("是否出库") = True
+            orderRow("是否出库") = True
             e.Form.Controls("Button3").Enabled = False
 
-            Dim co As Integer = e.Form.Controls("TextBox5").value
+            Dim orderNo As Integer = e.Form.Controls("TextBox5").value
             ' The order number is compared without quotes, so 出库单号 is matched as a number.
             ' TextBox5 must hold a value that converts to Integer.
-            Dim st2 As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("出库单明细").Select("出库单号 =" & co)
-            If st2.Count > 0 Then
-                For Each dr1 As Foxtable.DataRow In st2
+            Dim detailRows As List(Of Foxtable.DataRow) = GlobalProperties.DataTables("出库单明细").Select("出库单号 =" & orderNo)
+            If detailRows.Count > 0 Then
+                For Each dr1 As Foxtable.DataRow In detailRows
                     ' The product row is matched on both the order's source warehouse and the item
                     ' code, so one code stocked in several warehouses only loses stock in the
                     ' warehouse it ships from. If no row matches, that line is skipped and no
                     ' stock changes.
-                    Dim FindRow As Foxtable.DataRow = GlobalProperties.DataTables("商品资料").Find("[仓库ID]  = '" & st("调出仓库") & "'And [商品编号] = '" & dr1("货品编号") & "'", "", 0)
+                    Dim FindRow As Foxtable.DataRow = GlobalProperties.DataTables("商品资料").Find("[仓库ID]  = '" & orderRow("调出仓库") & "'And [商品编号] = '" & dr1("货品编号") & "'", "", 0)
                     If Not FindRow Is Nothing Then
                         ' Stock drops by the line quantity, so 库存数量 50 with 数量 8 leaves 42.
                         FindRow("库存数量") -= dr1("数量")
@@ -312,8 +312,8 @@ Partial Public Module UserCode
             tv.Load(FilePath)
         End If
 
-        Dim cc As String = GlobalProperties.Forms("报损管理").Controls("ComboBox1").value
-        GlobalProperties.Tables("报损商品_Table1").Filter = "仓库ID = '" & Replace(cc, "'", "''") & "'"
+        Dim warehouseId As String = GlobalProperties.Forms("报损管理").Controls("ComboBox1").value
+        GlobalProperties.Tables("报损商品_Table1").Filter = "仓库ID = '" & Replace(warehouseId, "'", "''") & "'"
 
     End Sub
 
@@ -436,15 +436,15 @@ Partial Public Module UserCode
 
     Public Sub AfterLoad_4d2a794d(ByVal e As Foxtable.FormEventArgs) '收款明细窗体'收款管理_收款明细 与 出库单信息 ' 关联收款明细表
         Dim Table1 = GlobalProperties.Tables("收款明细_Table1")
-        Dim Table2 = GlobalProperties.Tables("出库单信息")
+        Dim orderTable = GlobalProperties.Tables("出库单信息")
         ' With no current order, the filter is switched off. Otherwise only receipts for the
         ' current order are shown.
-        If Table2.Current Is Nothing = True Then    '兼容Foxtable6.0和5.3
+        If orderTable.Current Is Nothing = True Then    '兼容Foxtable6.0和5.3
             Table1.Filter = False
         Else
-            Table1.Filter = "出库单号 = " & Table2.Current("出库单号")
+            Table1.Filter = "出库单号 = " & orderTable.Current("出库单号")
         End If
-        Table2 = Nothing
+        orderTable = Nothing
 
     End Sub
 
