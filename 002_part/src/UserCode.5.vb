@@ -134,18 +134,8 @@ Partial Public Module UserCode
         GlobalProperties.Forms("出库单信息").Open(Integer.MaxValue, Integer.MaxValue) ' 强调
         GlobalProperties.MainTable = GlobalProperties.Tables("出库单信息")  '查看出库历史
 
-        Dim sl As String
-        Dim is1 As Boolean = False
-
-        ' A Boolean concatenated into the string gives "是否出库 = False", so only unshipped orders
-        ' are listed.
-        sl = "是否出库 = " & is1
-
-        If sl > "" Then
-            GlobalProperties.Tables("出库单信息").Filter = sl
-
-
-        End If
+        ' Only unshipped orders are listed.
+        GlobalProperties.Tables("出库单信息").Filter = "是否出库 = False"
     End Sub
 
     Public Sub Click_42acff77(ByVal e As Foxtable.ControlEventArgs) '删除整合明细
