@@ -9,10 +9,10 @@ Partial Public Module UserCode
 
     Public Sub Click_4ddc23df(ByVal e As Foxtable.ControlEventArgs)
         Dim filter As String
-        Dim form As String = CStr(e.Form.Controls("ComboBox1").value)
+        Dim field As String = CStr(e.Form.Controls("ComboBox1").value)
         Dim textbox1 As Object = e.Form.Controls("TextBox1")
 
-        Select Case form
+        Select Case field
             Case "商品编号"
                 If textbox1.Value IsNot Nothing Then
                     filter = "商品编号 = '" & Replace(textbox1.Value, "'", "''") & "'"
@@ -180,10 +180,10 @@ Partial Public Module UserCode
 
     Public Sub Click_5303ae47(ByVal e As Foxtable.ControlEventArgs)
         Dim filter As String
-        Dim form As String = CStr(e.Form.Controls("ComboBox1").value)
+        Dim field As String = CStr(e.Form.Controls("ComboBox1").value)
         Dim textbox1 As Object = e.Form.Controls("TextBox1")
 
-        Select Case form
+        Select Case field
             Case "报损单号"
                 If textbox1.Value IsNot Nothing Then
                     ' 报损单号 is compared without quotes, so the box must hold a number. The other
@@ -282,7 +282,7 @@ Partial Public Module UserCode
     Public Sub Click_5508aed7(ByVal e As Foxtable.ControlEventArgs)
 
         Dim row As Foxtable.DataRow
-        Dim Row2 As Row
+        Dim headerRow As Row
         Dim PID As String
         Dim money As Double
         PID = CStr(e.Form.Controls("TextBox1").value)
@@ -290,13 +290,13 @@ Partial Public Module UserCode
 
         ' The header is saved only if at least one detail row carries this 采购单ID.
         row = GlobalProperties.DataTables("入库单明细").Find("采购单ID = " & PID)
-        Row2 = GlobalProperties.Tables("入库单信息").Current
+        headerRow = GlobalProperties.Tables("入库单信息").Current
         If row IsNot Nothing Then
 
             money = CDbl(e.Form.Controls("TextBox7").value)
-            Row2("实付总金额") = money
+            headerRow("实付总金额") = money
             ' The amount owed starts equal to the amount payable.
-            Row2("欠款金额") = money
+            headerRow("欠款金额") = money
 
 
             ' The header is saved before the details and is locked only after both saves.
@@ -405,8 +405,8 @@ Partial Public Module UserCode
 
             Dim ID As Integer
             ID = e.Form.Controls("TextBox1").value
-            Dim fx As Foxtable.DataRow
-            Dim gc As String
+            Dim productRow As Foxtable.DataRow
+            Dim filter As String
             Dim lst As List(Of Foxtable.DataRow)
 
             lst = GlobalProperties.DataTables("报溢明细").Select("报溢单号 =" & ID)
@@ -415,13 +415,13 @@ Partial Public Module UserCode
 
                     ' The product is matched by both warehouse and code. If no product matches,
                     ' that detail line is skipped without notice.
-                    gc = "[仓库ID]  = '" & Row("仓库ID") & "'And [商品编号] = '" & dr("货品编号") & "'"
-                    fx = GlobalProperties.DataTables("商品资料").Find(gc)
+                    filter = "[仓库ID]  = '" & Row("仓库ID") & "'And [商品编号] = '" & dr("货品编号") & "'"
+                    productRow = GlobalProperties.DataTables("商品资料").Find(filter)
 
 
-                    If fx IsNot Nothing Then
+                    If productRow IsNot Nothing Then
 
-                        fx("库存数量") += dr("数量")
+                        productRow("库存数量") += dr("数量")
 
                     End If
 
