@@ -375,16 +375,8 @@ Partial Public Module UserCode
         GlobalProperties.Forms("入库单信息").Open(Integer.MaxValue, Integer.MaxValue) '用最大值标记，以弹出窗口避免被导航窗体覆盖
         GlobalProperties.MainTable = GlobalProperties.Tables("入库单信息")
 
-        Dim filter As String
-        Dim testvari As Boolean = False
-
-        ' The Boolean is concatenated as "False", so only receipts not yet put into stock are
-        ' listed. The test below is always true.
-        filter = "是否入库 = " & testvari
-
-        If filter > "" Then
-            GlobalProperties.Tables("入库单信息").Filter = filter
-        End If
+        ' Only receipts not yet put into stock are listed.
+        GlobalProperties.Tables("入库单信息").Filter = "是否入库 = False"
 
     End Sub
 
