@@ -14,19 +14,19 @@ Partial Public Module UserCode
             Dim row As Row = GlobalProperties.Tables("商品调拨").Current
             row("是否审核") = True
             e.Form.Controls("Button7").Enabled = False
-            Dim count As Integer = e.Form.Controls("TextBox1").value
+            Dim billNo As Integer = e.Form.Controls("TextBox1").value
             ' TextBox1 must hold a numeric bill number. It is converted to Integer and placed
             ' unquoted in the filter.
-            Dim mingxi As List(Of DataRow) = GlobalProperties.DataTables("调拨明细").Select("调拨单号 =" & count)
+            Dim mingxi As List(Of DataRow) = GlobalProperties.DataTables("调拨明细").Select("调拨单号 =" & billNo)
 
             '计算数量
             If mingxi.Count > 0 Then
                 For Each rowss As DataRow In mingxi
                     ' Stock rows are keyed by warehouse ID plus product code. A line with no
                     ' source row is skipped, so nothing is deducted for it.
-                    Dim price As DataRow = GlobalProperties.DataTables("商品资料").Find("[仓库ID]  = '" & row("调出仓库") & "'And [商品编号] = '" & rowss.Item("货品编号") & "'", "", 0)
-                    If Not price Is Nothing Then
-                        With price
+                    Dim sourceRow As DataRow = GlobalProperties.DataTables("商品资料").Find("[仓库ID]  = '" & row("调出仓库") & "'And [商品编号] = '" & rowss.Item("货品编号") & "'", "", 0)
+                    If Not sourceRow Is Nothing Then
+                        With sourceRow
                             .Item("库存数量") -= rowss("数量")
                         End With
                     End If
@@ -44,11 +44,11 @@ Partial Public Module UserCode
                         ' With no destination row, a new one is made by copying every column of
                         ' the source warehouse's row for the same product; with neither, the line
                         ' is skipped.
-                        Dim daoru As DataRow = GlobalProperties.DataTables("商品资料").Find("[仓库ID]  = '" & row("调出仓库") & "'And [商品编号] = '" & rowss.Item("货品编号") & "'", "", 0)
-                        If daoru Is Nothing Then Continue For
+                        Dim sourceRow As DataRow = GlobalProperties.DataTables("商品资料").Find("[仓库ID]  = '" & row("调出仓库") & "'And [商品编号] = '" & rowss.Item("货品编号") & "'", "", 0)
+                        If sourceRow Is Nothing Then Continue For
                         Dim addrow1 As DataRow = GlobalProperties.DataTables("商品资料").AddNew(1)
                         For Each col As DataCol In GlobalProperties.DataTables("商品资料").DataCols
-                            addrow1(col.Name) = daoru(col.Name)
+                            addrow1(col.Name) = sourceRow(col.Name)
                         Next
                         ' These two assignments must follow the column copy, or the copy would
                         ' overwrite them. Example: moving 5 units to a warehouse without the
@@ -143,10 +143,10 @@ Partial Public Module UserCode
             Dim row As Row = GlobalProperties.Tables("商品整合").Current
             row("是否审核") = True
             e.Form.Controls("Button7").Enabled = False
-            Dim count As Integer = e.Form.Controls("TextBox1").value
-            Dim mingxi As List(Of DataRow) = GlobalProperties.DataTables("整合明细").Select("整合单号 =" & count)
+            Dim billNo As Integer = e.Form.Controls("TextBox1").value
+            Dim mingxi As List(Of DataRow) = GlobalProperties.DataTables("整合明细").Select("整合单号 =" & billNo)
             ' The merge bill is used without a null check, so this number must exist in 商品整合.
-            Dim zhonghe As DataRow = GlobalProperties.DataTables("商品整合").Find("整合单号 =" & count, "", 0)
+            Dim zhonghe As DataRow = GlobalProperties.DataTables("商品整合").Find("整合单号 =" & billNo, "", 0)
 
             Dim daoru As DataRow = GlobalProperties.DataTables("商品资料").Find("[仓库ID]  = '" & zhonghe("仓库ID") & "'And [商品编号] = '" & zhonghe("商品编号") & "'", "", 0)
             If Not daoru Is Nothing Then
@@ -162,9 +162,9 @@ Partial Public Module UserCode
             '计算数量
             If mingxi.Count > 0 Then
                 For Each rowss As DataRow In mingxi
-                    Dim price As DataRow = GlobalProperties.DataTables("商品资料").Find("[仓库ID]  = '" & zhonghe("仓库ID") & "'And [商品编号] = '" & rowss.Item("货品编号") & "'", "", 0)
-                    If Not price Is Nothing Then
-                        With price
+                    Dim componentRow As DataRow = GlobalProperties.DataTables("商品资料").Find("[仓库ID]  = '" & zhonghe("仓库ID") & "'And [商品编号] = '" & rowss.Item("货品编号") & "'", "", 0)
+                    If Not componentRow Is Nothing Then
+                        With componentRow
                             .Item("库存数量") -= rowss("数量")
 
                         End With
@@ -339,8 +339,8 @@ Partial Public Module UserCode
 
 
 
-            Dim count As Integer = e.Form.Controls("TextBox1").value
-            Dim mingxi As List(Of DataRow) = GlobalProperties.DataTables("盘点明细").Select("盘点单号 =" & count)
+            Dim billNo As Integer = e.Form.Controls("TextBox1").value
+            Dim mingxi As List(Of DataRow) = GlobalProperties.DataTables("盘点明细").Select("盘点单号 =" & billNo)
 
             '计算数量
             If mingxi.Count > 0 Then
