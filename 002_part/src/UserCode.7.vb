@@ -70,7 +70,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_57c0cf9a(ByVal e As Foxtable.ControlEventArgs)
-        GlobalProperties.Forms("商品资料").Open(2147483647, 2147483647)
+        GlobalProperties.Forms("商品资料").Open(Integer.MaxValue, Integer.MaxValue)
         GlobalProperties.MainTable = GlobalProperties.Tables("商品资料")
 
     End Sub
@@ -129,7 +129,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_5b1fefc7(ByVal e As Foxtable.ControlEventArgs)
-        GlobalProperties.Forms("出入库商品").Open(2147483647, 2147483647)
+        GlobalProperties.Forms("出入库商品").Open(Integer.MaxValue, Integer.MaxValue)
 
     End Sub
 
@@ -204,7 +204,7 @@ Partial Public Module UserCode
         '将主表设置为统计表
         GlobalProperties.MainTable = GlobalProperties.Tables("入库单统计")
         '打开"返回"窗口并显示统计表
-        GlobalProperties.Forms("返回").OpenTo("入库单统计", 2147483647)
+        GlobalProperties.Forms("返回").OpenTo("入库单统计", Integer.MaxValue)
 
         CType(GlobalProperties.Forms("返回").Controls("Label1"), Foxtable.WinForm.Label).Text = "入库单明细"
         GlobalProperties.Forms("返回").Controls("TextBox1").Value = "提示: 统计入库商品数量和金额,并计算入库商品数量和金额的比例."
@@ -240,14 +240,14 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_5c2e1c60(ByVal e As Foxtable.ControlEventArgs)
-        GlobalProperties.Forms("窗口1").Open(2147483647, 2147483647)
+        GlobalProperties.Forms("窗口1").Open(Integer.MaxValue, Integer.MaxValue)
         GlobalProperties.MainTable = GlobalProperties.Tables("商品资料")
 
     End Sub
 
     Public Sub Click_5c464852(ByVal e As Foxtable.ControlEventArgs)
         GlobalProperties.Tables("商品报溢").AddNew 'AddNew新增一行数据
-        GlobalProperties.Forms("报溢管理").Open(2147483647, 2147483647)
+        GlobalProperties.Forms("报溢管理").Open(Integer.MaxValue, Integer.MaxValue)
 
     End Sub
 
@@ -364,7 +364,7 @@ Partial Public Module UserCode
 
     Public Sub Click_5dcb2b18(ByVal e As Foxtable.ControlEventArgs)
         GlobalProperties.Tables("商品资料").AddNew 'AddNew新增一行数据
-        GlobalProperties.Forms("添加商品").Open(2147483647, 2147483647)
+        GlobalProperties.Forms("添加商品").Open(Integer.MaxValue, Integer.MaxValue)
 
 
     End Sub
