@@ -106,16 +106,16 @@ Partial Public Module UserCode
     Public Sub Click_64289d06(ByVal e As Foxtable.ControlEventArgs)
         '请在此处输入事件代码
         Dim temp As String
-        Dim com As String
+        Dim field As String
         Dim valu
 
 
-        com = e.Form.Controls("ComboBox1").value
+        field = e.Form.Controls("ComboBox1").value
         
         ' This holds the control itself, not its value, so each case reads .Value late-bound.
         valu = e.Form.Controls("TextBox1")
 
-         Select Case com
+         Select Case field
                     Case "客户名称"
                         ' An empty box clears the filter instead of filtering on a blank value.
                         If valu.Value IsNot Nothing Then
@@ -217,17 +217,17 @@ Partial Public Module UserCode
     Public Sub NodeMouseDoubleClick_65fbde8d(ByVal e As Foxtable.TreeViewEventArgs)
         '请在此处输入事件代码
 
-        Dim Fname As String
+        Dim warehouse As String
         Dim text As String
-        Fname = Forms("报损管理").Controls("ComboBox1").value
+        warehouse = Forms("报损管理").Controls("ComboBox1").value
         text = e.Node.Text
 
         ' A root node filters by warehouse alone, and a child node adds its text as the product
         ' type. The warehouse comes from the 报损管理 form's combo box.
         If e.Node.Level = 0 Then
-            Tables("报损商品_Table1").Filter = "[仓库ID] = '" & Fname & "'"
+            Tables("报损商品_Table1").Filter = "[仓库ID] = '" & warehouse & "'"
         Else ' 双击子节点
-            Tables("报损商品_Table1").Filter = "[商品类型] = '" & text & "' And [仓库ID] = '" & Fname & "'"
+            Tables("报损商品_Table1").Filter = "[商品类型] = '" & text & "' And [仓库ID] = '" & warehouse & "'"
         End If
     End Sub
 
@@ -587,11 +587,11 @@ Partial Public Module UserCode
         tview.Load(path)
     End If
 
-    Dim Fname As String
+    Dim warehouse As String
     
-    FName = Forms("拆分管理").Controls("ComboBox1").value
+    warehouse = Forms("拆分管理").Controls("ComboBox1").value
     ' The split-goods list is limited to the warehouse chosen on the 拆分管理 form.
-    Tables("被拆分商品_Table1").Filter = "仓库ID = '" & FName & "'"
+    Tables("被拆分商品_Table1").Filter = "仓库ID = '" & warehouse & "'"
     End Sub
 
 End Module
