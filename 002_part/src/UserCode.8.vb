@@ -13,10 +13,7 @@ Partial Public Module UserCode
 
     Public Sub AfterLoad_61def5b2(ByVal e As Foxtable.FormEventArgs)
         '请在此处输入事件代码
-        Dim sj As String
-        Dim zje As String
         Dim zd As Row
-        sj = e.Form.Controls("TextBox4").value
         zd = Tables("商品调拨").Current
         ' Each time the form loads, the current transfer's date is stamped with the current time,
         ' replacing any earlier value.
@@ -34,8 +31,6 @@ Partial Public Module UserCode
                 dt.Filter = "调拨单号 = " & ht.Current("调拨单号")
         End If
 
-
-        If zd IsNot Nothing Then zje = zd("总金额")
 
         e.Form.Controls("Button8").Enabled = false
         e.Form.Controls("Button7").Enabled = false
@@ -416,14 +411,7 @@ Partial Public Module UserCode
          Forms("调拨信息").Open
         GlobalProperties.MainTable = Tables("商品调拨")
 
-        Dim bool As Boolean 
-        bool = False
-        ' CStr(False) gives "False", so the list opens showing only unapproved transfers.
-        Dim temp As String = "是否审核 = " & CStr(bool)
-
-        If temp > "" Then
-            Tables("商品调拨").Filter = temp
-        End If
+        Tables("商品调拨").Filter = "是否审核 = False"
     End Sub
 
     Public Sub AfterLoad_6b53b3d8(ByVal e As Foxtable.FormEventArgs)
