@@ -87,7 +87,7 @@ Partial Public Module UserCode
     Public Sub NodeMouseDoubleClick_6fae94af(ByVal e As Foxtable.TreeViewEventArgs) 'TreeView NodeMouseDoubleClick 
         Dim ck As String = Forms("调拨明细").Controls("ComboBox1").value
         '仓库名称
-        Dim wzmc As String = e.Node.text
+        Dim productType As String = e.Node.text
 
         '给树形左边定位
         '定位商品资料表
@@ -97,7 +97,7 @@ Partial Public Module UserCode
             ' match the node text as 商品类型.
             Tables("调拨商品_Table1").Filter = "[仓库ID] = '" & ck & "'"
         Else
-            Tables("调拨商品_Table1").Filter = "[商品类型] = '" & wzmc & "' And [仓库ID] = '" & ck & "'"
+            Tables("调拨商品_Table1").Filter = "[商品类型] = '" & productType & "' And [仓库ID] = '" & ck & "'"
         End If
     End Sub
 
@@ -225,9 +225,9 @@ Partial Public Module UserCode
 
             Dim row As Foxtable.Row = Tables("商品拆分").Current
             '当前行信息
-            Dim crrow As Foxtable.DataRow
+            Dim detail As Foxtable.DataRow
             ' 通过拆分单号查找到商品拆分行
-            Dim InOutIDs As List(Of Foxtable.DataRow)
+            Dim details As List(Of Foxtable.DataRow)
             ' The order is marked approved and Button7 disabled first, so the same split cannot be
             ' approved twice from this form.
             row("是否审核") = True
@@ -236,31 +236,31 @@ Partial Public Module UserCode
             ' fails here before any stock changes.
             Dim ddh As Integer = e.Form.Controls("TextBox1").value
             '定位商品拆分
-            InOutIDs = Foxtable.DataTables("拆分明细").Select("拆分单号 =" & ddh)
-            Dim ttrow As Foxtable.DataRow = Foxtable.DataTables("商品拆分").Find("拆分单号 =" & ddh, "", 0)
+            details = Foxtable.DataTables("拆分明细").Select("拆分单号 =" & ddh)
+            Dim splitRow As Foxtable.DataRow = Foxtable.DataTables("商品拆分").Find("拆分单号 =" & ddh, "", 0)
             '定位商品资料
-            Dim wtrow As Foxtable.DataRow = Foxtable.DataTables("商品资料").Find("[仓库ID]  = '" & ttrow("仓库ID") & "'And [商品编号] = '" & ttrow("商品编号") & "'", "", 0)
-            If Not wtrow Is Nothing Then
-                With wtrow
+            Dim sourceRow As Foxtable.DataRow = Foxtable.DataTables("商品资料").Find("[仓库ID]  = '" & splitRow("仓库ID") & "'And [商品编号] = '" & splitRow("商品编号") & "'", "", 0)
+            If Not sourceRow Is Nothing Then
+                With sourceRow
                     ' The source product in the split's warehouse loses the split quantity, e.g.
                     ' 数量 5 takes 库存数量 from 12 down to 7.
-                    .Item("库存数量") -= ttrow("数量")
+                    .Item("库存数量") -= splitRow("数量")
                 End With
             End If
 
             ' All saving happens inside this branch, so with no detail rows the stock change and
             ' approval flag above stay unsaved.
-            If InOutIDs.Count > 0 Then
+            If details.Count > 0 Then
                 ' Each detail item gains its own quantity in the same warehouse, e.g. details of
                 ' 10 and 20 add 10 and 20 to those products. Items with no matching 商品资料 row are
                 ' skipped.
-                For Each crrow In InOutIDs
+                For Each detail In details
                     '定位商品资料
-                    Dim wlrow As Foxtable.DataRow = Foxtable.DataTables("商品资料").Find("[仓库ID]  = '" & ttrow("仓库ID") & "'And [商品编号] = '" & crrow("货品编号") & "'", "", 0)
+                    Dim partRow As Foxtable.DataRow = Foxtable.DataTables("商品资料").Find("[仓库ID]  = '" & splitRow("仓库ID") & "'And [商品编号] = '" & detail("货品编号") & "'", "", 0)
 
-                    If Not wlrow Is Nothing Then
-                        With wlrow
-                            .Item("库存数量") += crrow("数量")
+                    If Not partRow Is Nothing Then
+                        With partRow
+                            .Item("库存数量") += detail("数量")
                         End With
                     End If
                 Next
