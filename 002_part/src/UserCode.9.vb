@@ -194,14 +194,7 @@ Partial Public Module UserCode
         '设置主表格
         MainTable = Tables("入库单信息")
         '定位表格
-        Dim str As String
-        Dim b As Boolean = False
-        ' Concatenating False yields "是否审核 = False", so only unapproved receipts are listed; str
-        ' is never empty here.
-        str = "是否审核 = " & b
-        If str > "" Then
-            Tables("入库单信息").Filter = str '筛选表信息
-        End If
+        Tables("入库单信息").Filter = "是否审核 = False" '筛选表信息
     End Sub
 
     Public Sub Enter_7141ec79(ByVal e As Foxtable.ControlEventArgs) '按钮 Enter
