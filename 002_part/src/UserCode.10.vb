@@ -18,7 +18,7 @@ Public Sub Click_78356d29(ByVal e As  Foxtable.ControlEventArgs)
 End Sub
 #End Region
 
-#Region "系统提醒_统计报表_基础数据_入库管理_出库管理_库存管理_财务管理_系统管理_Click"
+#Region "统计报表_Click"
 Public Sub Click_78a2ce3c(ByVal e As  Foxtable.ControlEventArgs)
 	 Dim Remind = ctype(e.Form.Controls("系统提醒"),WinForm.PictureBox)
     Remind.BorderStyle = BorderStyle.None
@@ -39,8 +39,8 @@ Public Sub Click_78a2ce3c(ByVal e As  Foxtable.ControlEventArgs)
     Dim Outb = ctype(e.Form.Controls("出库管理"),WinForm.PictureBox)
     Outb.BorderStyle = BorderStyle.None
     '设置库存管理状态
-    Dim Deposit = ctype(e.Form.Controls("库存管理"),WinForm.PictureBox)
-    Deposit.BorderStyle = BorderStyle.None
+    Dim Stock = ctype(e.Form.Controls("库存管理"),WinForm.PictureBox)
+    Stock.BorderStyle = BorderStyle.None
     '设置财务管理状态
     Dim Fin = ctype(e.Form.Controls("财务管理"),WinForm.PictureBox)
     Fin.BorderStyle = BorderStyle.None
@@ -117,14 +117,14 @@ Public Sub Click_7a00e5af(ByVal e As  Foxtable.ControlEventArgs)
 End Sub
 #End Region
 
-#Region "入库单明细"
+#Region "出库单管理"
 Public Sub Click_7a158e6b(ByVal e As  Foxtable.ControlEventArgs)
 	 GlobalProperties.Tables("出库单信息").AddNew()
     GlobalProperties.Forms("出库单管理").Open()
 End Sub
 #End Region
 
-#Region "其他支出_Click"
+#Region "添加客户_取消_Click"
 Public Sub Click_7a5082af(ByVal e As  Foxtable.ControlEventArgs)
 	 ' Reject drops any unsaved edits to the current row before the form closes.
 	 GlobalProperties.Tables("客户基本资料").Current.Reject()
@@ -146,8 +146,8 @@ End Sub
 Public Sub Click_7b1819e9(ByVal e As  Foxtable.ControlEventArgs)
 	 Dim Tv As WinForm.TreeView = ctype(e.Form.Controls("TreeView1"),WinForm.TreeView)
     ' The new node goes under the selected node, or at root level when no node is selected.
-    Dim Tv1 As WinForm.TreeNode = If(Tv.SelectedNode Is Nothing, Tv.Nodes, Tv.SelectedNode.Nodes).Add("新节点")    '调用TreeView控件的Add方法添加结点
-    Tv.SelectedNode = Tv1       '将插入的结点设置为选中结点
+    Dim node As WinForm.TreeNode = If(Tv.SelectedNode Is Nothing, Tv.Nodes, Tv.SelectedNode.Nodes).Add("新节点")    '调用TreeView控件的Add方法添加结点
+    Tv.SelectedNode = node      '将插入的结点设置为选中结点
     Tv.Select()                 '将光标焦点置于TreeView控件中
     Tv.BeginEdit()              '开始在TreeView控件中编辑当前结点
 End Sub
@@ -175,7 +175,7 @@ Public Sub NodeMouseDoubleClick_7d2110de(ByVal e As  Foxtable.TreeViewEventArgs)
 End Sub
 #End Region
 
-#Region "Close_Click"
+#Region "添加跟单_保存_Click"
 Public Sub Click_7d57a121(ByVal e As  Foxtable.ControlEventArgs)
 	 ' A row without 跟单结果 is not saved, and the form stays open for correction.
 	 If GlobalProperties.Tables("跟单记录").Current.IsNull("跟单结果") Then
@@ -298,17 +298,15 @@ Public Sub AfterLoad_802af73c(ByVal e As  Foxtable.FormEventArgs)
 End Sub
 #End Region
 
-#Region "添加PictureBox2_Click"
+#Region "拆分管理_保存_Click"
 Public Sub Click_80465707(ByVal e As  Foxtable.ControlEventArgs)
-	 Dim String1 As String
+	 Dim 拆分单号 As String
 
-    String1 = e.Form.Controls("TextBox1").value
+    拆分单号 = e.Form.Controls("TextBox1").value
     Dim R As DataRow
-    Dim R1 As Row
     ' The record is only saved when at least one detail row carries this 拆分单号. Find returns
     ' Nothing when there is no such row.
-    R = GlobalProperties.DataTables("拆分明细").Find("拆分单号 = " & String1)
-    R1 = GlobalProperties.Tables("商品拆分").Current
+    R = GlobalProperties.DataTables("拆分明细").Find("拆分单号 = " & 拆分单号)
     If Not R Is Nothing Then
         ' The master row is saved before the details and then locked. The button states switch the
         ' form out of edit mode.
@@ -327,17 +325,13 @@ Public Sub Click_80465707(ByVal e As  Foxtable.ControlEventArgs)
 End Sub
 #End Region
 
-#Region "按入库单类型分类查询"
+#Region "未结账入库单"
 Public Sub Click_807539d2(ByVal e As  Foxtable.ControlEventArgs)
 	 GlobalProperties.Forms("入库单信息").Open()
     GlobalProperties.MainTable = GlobalProperties.Tables("入库单信息")
-    ' Concatenating the Boolean gives "是否结账 = False", which lists receipts that are not yet
+    ' The filter "是否结账 = False" lists receipts that are not yet
     ' settled.
-    DIM result As boolean = False
-    Dim str As String = "是否结账 = " & result
-    If str > "" Then
-        GlobalProperties.Tables("入库单信息").Filter = str
-    End If
+    GlobalProperties.Tables("入库单信息").Filter = "是否结账 = False"
 End Sub
 #End Region
 
@@ -347,7 +341,7 @@ Public Sub Click_826f9ca3(ByVal e As  Foxtable.ControlEventArgs)
 End Sub
 #End Region
 
-#Region "订单汇总_Click"
+#Region "整合管理_打印_Click"
 Public Sub Click_82ff1f34(ByVal e As  Foxtable.ControlEventArgs)
 	 ' Nothing is built when the project function net20sp1 returns False.
 	 If GlobalProperties.Functions.Execute("net20sp1") = False Then
@@ -424,7 +418,7 @@ Public Sub Click_84105743(ByVal e As  Foxtable.ControlEventArgs)
 End Sub
 #End Region
 
-#Region "新增_PictureBox1_Click"
+#Region "盘点管理_新增_Click"
 Public Sub Click_84d8c2e6(ByVal e As  Foxtable.ControlEventArgs)
 	 ' AddNew makes the new row current, so the details are filtered to its 盘点单号.
 	 Dim r As Row = GlobalProperties.Tables("库存盘点").AddNew()
@@ -643,7 +637,7 @@ Public Sub AfterLoad_8be25a86(ByVal e As  Foxtable.FormEventArgs)
 End Sub
 #End Region
 
-#Region "其他支出_Click"
+#Region "销售收款_取消_Click"
 Public Sub Click_8bec87fd(ByVal e As  Foxtable.ControlEventArgs)
 	 GlobalProperties.Tables("销售收款").Current.Reject()
     GlobalProperties.Forms("销售收款").Close()
