@@ -52,9 +52,9 @@ Partial Public Module UserCode
     Public Sub Click_8db55bf5(ByVal e As Foxtable.ControlEventArgs)
         '单击 按钮:搜索
         Dim FilterString As String
-        Dim HW As String = e.Form.Controls("ComboBox1").value
+        Dim field As String = e.Form.Controls("ComboBox1").value
         Dim t As Object = e.Form.Controls("TextBox1")
-        Select Case HW
+        Select Case field
             Case "商品编号"
                 If t.Value IsNot Nothing Then
                     ' Doubling each single quote keeps a typed apostrophe from ending the quoted
@@ -152,20 +152,20 @@ Partial Public Module UserCode
 
     Public Sub Click_92640bd4(ByVal e As Foxtable.ControlEventArgs)
         '单击 标签:____________________保存
-        Dim counttable As Foxtable.Row = Tables("采购付款").Current
-        Dim yh As String = e.Form.Controls("ComboBox3").value
+        Dim payment As Foxtable.Row = Tables("采购付款").Current
+        Dim accountName As String = e.Form.Controls("ComboBox3").value
         ' Both fields are checked first because the balance update below subtracts 付款金额.
         If Tables("采购付款").Current.IsNull("付款项目") Then
             MessageBox.Show("付款项目不能为空!")
         ElseIf Tables("采购付款").Current.IsNull("付款金额") Then
             MessageBox.Show("付款金额不能为空!")
-        ElseIf DataTables("银行账户信息").Find("[名称] = '" & yh & "'") Is Nothing Then
+        ElseIf DataTables("银行账户信息").Find("[名称] = '" & accountName & "'") Is Nothing Then
             MessageBox.Show("银行账户不能为空!")
 
         Else
-            Dim Dr As Foxtable.DataRow = DataTables("银行账户信息").Find("[名称] = '" & yh & "'")
+            Dim Dr As Foxtable.DataRow = DataTables("银行账户信息").Find("[名称] = '" & accountName & "'")
             ' The account balance drops by the payment amount, e.g. 5000 - 1200 = 3800.
-            Dr("金额") = Dr("金额") - counttable("付款金额")
+            Dr("金额") = Dr("金额") - payment("付款金额")
             ' The payment row is saved first, then the changed bank balance.
             Tables("采购付款").Current.Save()
             DataTables("银行账户信息").Save()
@@ -187,14 +187,9 @@ Partial Public Module UserCode
         '单击 标签:出库单信息
         Forms("出库单信息").Open()
         MainTable = Tables("出库单信息")
-        Dim JZ As Boolean = False
-        Dim fs As String
-        ' Concatenating a Boolean gives "是否结账 = False", so fs is never empty and only unsettled
+        ' The filter "是否结账 = False" means only unsettled
         ' rows are shown.
-        fs = "是否结账 = " & JZ
-        If fs > "" Then
-            Tables("出库单信息").Filter = fs
-        End If
+        Tables("出库单信息").Filter = "是否结账 = False"
 
     End Sub
 
@@ -289,18 +284,18 @@ Partial Public Module UserCode
 
     Public Sub CheckedChanged_969de8ce(ByVal e As Foxtable.ControlEventArgs)
         '状态已经更改 复选框:是否审核 复选框:是否结账 复选框:是否入库
-        Dim s As Boolean = e.Form.Controls("CheckBox1").Checked
-        Dim j As Boolean = e.Form.Controls("CheckBox2").Checked
-        Dim k As Boolean = e.Form.Controls("CheckBox3").Checked
+        Dim audited As Boolean = e.Form.Controls("CheckBox1").Checked
+        Dim settled As Boolean = e.Form.Controls("CheckBox2").Checked
+        Dim received As Boolean = e.Form.Controls("CheckBox3").Checked
 
         Dim fs As String
         ' Every box always adds a condition, so an unchecked box selects rows where that field is
         ' False, not rows of either value, e.g. "是否审核 = True And 是否结账 = False And 是否入库 = False".
-        fs = "是否审核 = " & s
+        fs = "是否审核 = " & audited
         If fs > "" Then fs += " And "
-        fs += "是否结账 = " & j
+        fs += "是否结账 = " & settled
         If fs > "" Then fs += " And "
-        fs += "是否入库 = " & k
+        fs += "是否入库 = " & received
 
         If fs > "" Then
             Tables("入库单信息").Filter = fs
@@ -309,14 +304,14 @@ Partial Public Module UserCode
 
     Public Sub CheckedChanged_96ec00fb(ByVal e As Foxtable.ControlEventArgs)
         '状态已经更改 复选框:是否盘点 复选框:是否调库
-        Dim s As Boolean = e.Form.Controls("CheckBox1").Checked
-        Dim j As Boolean = e.Form.Controls("CheckBox2").Checked
+        Dim counted As Boolean = e.Form.Controls("CheckBox1").Checked
+        Dim adjusted As Boolean = e.Form.Controls("CheckBox2").Checked
         Dim fs As String
         ' As in the goods-in filter, both flags are always constrained, e.g. "是否盘点 = False And
         ' 是否调库 = True".
-        fs = "是否盘点 = " & s
+        fs = "是否盘点 = " & counted
         If fs > "" Then fs += " And "
-        fs += "是否调库 = " & j
+        fs += "是否调库 = " & adjusted
         If fs > "" Then
             Tables("库存盘点").Filter = fs
         End If
