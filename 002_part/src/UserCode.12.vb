@@ -53,25 +53,25 @@ Partial Public Module UserCode
         For Each n As String In {"订单未审核", "订单未结账", "订单未出库", "采购未审核", "采购未结账", "采购未入库", "报损未审核", "报溢未审核", "拆分未审核", "调拨未审核", "整合未审核", "未盘点", "未调库"}
             GlobalProperties.Forms("基础数据").Controls(n).Value = 0
         Next
-        Dim Q, W, EE, R, TT, Y, U, OO As Integer
+        Dim DingdanWeishenhe, DingdanWeijiezhang, DingdanWeichuku, CaigouWeishenhe, CaigouWeijiezhang, CaigouWeiruku, BaosunWeishenhe, BaoyiWeishenhe As Integer
 
         For Each c As Foxtable.DataRow In GlobalProperties.DataTables("出库单信息").DataRows
 
             If c.Item("是否审核") = False Then
-                Q += 1
-                GlobalProperties.Forms("基础数据").Controls("订单未审核").Value = Q
+                DingdanWeishenhe += 1
+                GlobalProperties.Forms("基础数据").Controls("订单未审核").Value = DingdanWeishenhe
 
             End If
 
             If c.Item("是否结账") = False Then
-                W += 1
-                GlobalProperties.Forms("基础数据").Controls("订单未结账").Value = W
+                DingdanWeijiezhang += 1
+                GlobalProperties.Forms("基础数据").Controls("订单未结账").Value = DingdanWeijiezhang
 
             End If
 
             If c.Item("是否出库") = False Then
-                EE += 1
-                GlobalProperties.Forms("基础数据").Controls("订单未出库").Value = EE
+                DingdanWeichuku += 1
+                GlobalProperties.Forms("基础数据").Controls("订单未出库").Value = DingdanWeichuku
 
             End If
 
@@ -80,20 +80,20 @@ Partial Public Module UserCode
         For Each c As Foxtable.DataRow In GlobalProperties.DataTables("入库单信息").DataRows
 
             If c.Item("是否审核") = False Then
-                R += 1
-                GlobalProperties.Forms("基础数据").Controls("采购未审核").Value = R
+                CaigouWeishenhe += 1
+                GlobalProperties.Forms("基础数据").Controls("采购未审核").Value = CaigouWeishenhe
 
             End If
 
             If c.Item("是否结账") = False Then
-                TT += 1
-                GlobalProperties.Forms("基础数据").Controls("采购未结账").Value = TT
+                CaigouWeijiezhang += 1
+                GlobalProperties.Forms("基础数据").Controls("采购未结账").Value = CaigouWeijiezhang
 
             End If
 
             If c.Item("是否入库") = False Then
-                Y += 1
-                GlobalProperties.Forms("基础数据").Controls("采购未入库").Value = Y
+                CaigouWeiruku += 1
+                GlobalProperties.Forms("基础数据").Controls("采购未入库").Value = CaigouWeiruku
 
             End If
 
@@ -104,9 +104,9 @@ Partial Public Module UserCode
             If c.Item("是否审核") = False Then
 
 
-                U += 1
+                BaosunWeishenhe += 1
 
-                GlobalProperties.Forms("基础数据").Controls("报损未审核").Value = U
+                GlobalProperties.Forms("基础数据").Controls("报损未审核").Value = BaosunWeishenhe
 
             End If
            
@@ -117,9 +117,9 @@ Partial Public Module UserCode
             If c.Item("是否审核") = False Then
 
 
-                OO += 1
+                BaoyiWeishenhe += 1
 
-                GlobalProperties.Forms("基础数据").Controls("报溢未审核").Value = OO
+                GlobalProperties.Forms("基础数据").Controls("报溢未审核").Value = BaoyiWeishenhe
 
             End If
     
@@ -295,13 +295,13 @@ Partial Public Module UserCode
 
     Sub Click_a333a96a(ByVal e as Foxtable.ControlEventArgs)
 
-        Dim Dicret As Foxtable.Row
+        Dim Baosun As Foxtable.Row
         Dim BaosunNO As Integer
 
         ' Only users in the 审核 role may approve. Others get a message and nothing changes.
         If GlobalProperties.User.IsRole("审核") Then
-            Dicret = GlobalProperties.Tables("商品报损").Current
-            Dicret("是否审核") = True
+            Baosun = GlobalProperties.Tables("商品报损").Current
+            Baosun("是否审核") = True
 
 
             e.Form.Controls("Button7").Enabled = False
@@ -318,7 +318,7 @@ Partial Public Module UserCode
 
                     ' The product is matched on the loss document's warehouse plus the item code.
                     ' A detail line with no matching product is skipped without notice.
-                    B = GlobalProperties.DataTables("商品资料").Find("[仓库ID]  = '" & Dicret.Item("仓库ID") & "'And [商品编号] = '" & n.Item("货品编号") & "'")
+                    B = GlobalProperties.DataTables("商品资料").Find("[仓库ID]  = '" & Baosun.Item("仓库ID") & "'And [商品编号] = '" & n.Item("货品编号") & "'")
                     If B Is Nothing = False Then
 
                         B("库存数量") -= n.Item("数量")
@@ -375,7 +375,7 @@ Partial Public Module UserCode
         If GlobalProperties.Tables("商品整合").Rows.Count > 0 AndAlso Row.Item("是否审核") = False Then
 
             GlobalProperties.Tables("商品整合").Current.Locked = False
-            GlobalProperties.Forms("整合管理").Open(2147483647, 2147483647)
+            GlobalProperties.Forms("整合管理").Open(Integer.MaxValue, Integer.MaxValue)
         End If
 
     End Sub
@@ -383,7 +383,7 @@ Partial Public Module UserCode
     Sub Click_a3afd1dd(ByVal e as Foxtable.ControlEventArgs)
 
         GlobalProperties.Tables("相关联系人").AddNew
-        GlobalProperties.Forms("添加联系人").Open(2147483647, 2147483647)
+        GlobalProperties.Forms("添加联系人").Open(Integer.MaxValue, Integer.MaxValue)
 
     End Sub
 
