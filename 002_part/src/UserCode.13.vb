@@ -167,10 +167,10 @@ Partial Public Module UserCode
 
     Public Sub Click_a6162e1f(ByVal e As Foxtable.ControlEventArgs)
         '商品调拨
-        Dim Rows As Foxtable.Row = Tables("商品调拨").Current
+        Dim CurrentRow As Foxtable.Row = Tables("商品调拨").Current
         ' Only unapproved transfers can be edited; the current row is unlocked so the form can
         ' change it.
-        If Foxtable.GlobalProperties.Tables("商品调拨").Rows.Count > 0 AndAlso Rows("是否审核") = False Then
+        If Foxtable.GlobalProperties.Tables("商品调拨").Rows.Count > 0 AndAlso CurrentRow("是否审核") = False Then
             Foxtable.GlobalProperties.Tables("商品调拨").Current.Locked = False
             Foxtable.GlobalProperties.Forms("调拨明细").Open()
         End If
@@ -219,9 +219,9 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_a9d123da(ByVal e As Foxtable.ControlEventArgs)
-        Dim Rows As Foxtable.Row = Tables("商品报溢").Current
+        Dim CurrentRow As Foxtable.Row = Tables("商品报溢").Current
         ' Only unapproved overflow reports can be edited.
-        If Foxtable.GlobalProperties.Tables("商品报溢").Rows.Count > 0 AndAlso Rows("是否审核") = False Then
+        If Foxtable.GlobalProperties.Tables("商品报溢").Rows.Count > 0 AndAlso CurrentRow("是否审核") = False Then
             Foxtable.GlobalProperties.Tables("商品报溢").Current.Locked = False
             Foxtable.GlobalProperties.Forms("报溢管理").Open()
         End If
@@ -250,7 +250,7 @@ Partial Public Module UserCode
     Public Sub CheckedChanged_ab5b8faa(ByVal e As Foxtable.ControlEventArgs)
         Dim Filter As String
         Dim IsInventory As Boolean = e.Form.Controls("CheckBox1").Checked
-        Dim isTransfer As Boolean = e.Form.Controls("CheckBox2").Checked
+        Dim IsAdjusted As Boolean = e.Form.Controls("CheckBox2").Checked
 
         ' Each checkbox always adds a condition, so an unchecked box means False rather than any
         ' value, e.g. "是否盘点 = True And 是否调库 = False".
@@ -258,7 +258,7 @@ Partial Public Module UserCode
         If Filter > "" Then
             Filter &= " And "
         End If
-        Filter &= "是否调库 = " & isTransfer
+        Filter &= "是否调库 = " & IsAdjusted
 
         If Filter > "" Then
             Foxtable.GlobalProperties.Tables("库存盘点").Filter = Filter
@@ -266,10 +266,10 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_ab784783(ByVal e As Foxtable.ControlEventArgs)
-        Dim Rows As Foxtable.Row = Tables("出库单信息").Current
+        Dim CurrentRow As Foxtable.Row = Tables("出库单信息").Current
         ' Approved outbound orders must not be deleted; the row is unlocked first so the delete is
         ' allowed.
-        If Foxtable.GlobalProperties.Tables("出库单信息").Rows.Count > 0 AndAlso Rows("是否审核") = False Then
+        If Foxtable.GlobalProperties.Tables("出库单信息").Rows.Count > 0 AndAlso CurrentRow("是否审核") = False Then
             Foxtable.GlobalProperties.Tables("出库单信息").Current.Locked = False
             Foxtable.GlobalProperties.Tables("出库单信息").Current.Delete()
 
@@ -318,15 +318,15 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub NodeMouseDoubleClick_aefef250(ByVal e As Foxtable.TreeViewEventArgs)
-        Dim Rows As Foxtable.Row = Foxtable.GlobalProperties.Tables("商品资料").Current
+        Dim CurrentRow As Foxtable.Row = Foxtable.GlobalProperties.Tables("商品资料").Current
         Dim NodeName As String
 
         NodeName = CType(e.Node, CustomTreeNodeProperty).Text
         ' Nodes at every level write their own text as the product type.
         If e.Node.Level = 0 Then
-            Rows("商品类型") = NodeName
+            CurrentRow("商品类型") = NodeName
         Else
-            Rows("商品类型") = NodeName
+            CurrentRow("商品类型") = NodeName
         End If
         ' The dropdown closes once a type is chosen.
         e.Form.DropDownBox.CloseDropdown()
@@ -363,7 +363,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_b00b2007(ByVal e As Foxtable.ControlEventArgs)
-        Dim Rows As Foxtable.Row = Tables("销售收款").Current
+        Dim CurrentRow As Foxtable.Row = Tables("销售收款").Current
         Dim AccountName As String = e.Form.Controls("ComboBox3").value
 
         ' The checks run before any balance changes; on a missing project, amount or account the
@@ -377,15 +377,13 @@ Partial Public Module UserCode
             System.Windows.Forms.MessageBox.Show("银行账户不能为空!")
 
         Else
-            Dim Rows1 As Foxtable.DataRow
-            Dim numStr As String
+            Dim AccountRow As Foxtable.DataRow
             ' Single quotes in the account name are doubled so it stays one string literal, e.g.
             ' O'Neil becomes [名称] = 'O''Neil'.
-            numStr = "[名称] = '" & Replace(AccountName, "'", "''") & "'"
-            Rows1 = Foxtable.GlobalProperties.DataTables("银行账户信息").Find(numStr)
+            AccountRow = Foxtable.GlobalProperties.DataTables("银行账户信息").Find("[名称] = '" & Replace(AccountName, "'", "''") & "'")
             ' The receipt amount is added to the selected account's balance, so a receipt of 500
             ' on a balance of 1200 leaves 1700.
-            Rows1("金额") = Rows1("金额") + Rows("收款金额")
+            AccountRow("金额") = AccountRow("金额") + CurrentRow("收款金额")
             ' The receipt row is saved first, then the bank account table, and only after both
             ' does the income form close.
             Foxtable.GlobalProperties.Tables("销售收款").Current.Save()
@@ -398,23 +396,23 @@ Partial Public Module UserCode
 
     Public Sub CheckedChanged_b1703d39(ByVal e As Foxtable.ControlEventArgs)
         Dim Filter As String
-        Dim IsBilling As Boolean = e.Form.Controls("CheckBox1").Checked
-        Dim IsBilled As Boolean = e.Form.Controls("CheckBox2").Checked
-        Dim IsBookkeeping As Boolean = e.Form.Controls("CheckBox3").Checked
+        Dim IsApproved As Boolean = e.Form.Controls("CheckBox1").Checked
+        Dim IsSettled As Boolean = e.Form.Controls("CheckBox2").Checked
+        Dim IsReceived As Boolean = e.Form.Controls("CheckBox3").Checked
 
 
         '过滤采购订单
-        Filter = "是否审核 = " & IsBilling
+        Filter = "是否审核 = " & IsApproved
 
         If Filter > "" Then
             Filter &= " And "
         End If
-        Filter &= "是否结账 = " & IsBilled
+        Filter &= "是否结账 = " & IsSettled
 
         If Filter > "" Then
             Filter &= " And "
         End If
-        Filter &= "是否入库 = " & IsBookkeeping
+        Filter &= "是否入库 = " & IsReceived
 
         If Filter > "" Then
             Foxtable.GlobalProperties.Tables("入库单信息").Filter = Filter
@@ -454,9 +452,9 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_b4052c35(ByVal e As Foxtable.ControlEventArgs)
-        Dim Rows As Foxtable.Row = Tables("商品拆分").Current
+        Dim CurrentRow As Foxtable.Row = Tables("商品拆分").Current
         ' Only unapproved split orders can be edited.
-        If Foxtable.GlobalProperties.Tables("商品拆分").Rows.Count > 0 AndAlso Rows("是否审核") = False Then
+        If Foxtable.GlobalProperties.Tables("商品拆分").Rows.Count > 0 AndAlso CurrentRow("是否审核") = False Then
             Foxtable.GlobalProperties.Tables("商品拆分").Current.Locked = False
             Foxtable.GlobalProperties.Forms("拆分管理").Open()
         End If
