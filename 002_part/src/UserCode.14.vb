@@ -16,9 +16,9 @@ Partial Public Module UserCode
     ''' </summary>
     Public Sub Click_b7e150c9(ByVal e As Foxtable.ControlEventArgs)
         Dim sFilter As String
-        Dim i As String = e.Form.Controls("ComboBox1").value
+        Dim fieldName As String = e.Form.Controls("ComboBox1").value
         Dim D As Object = e.Form.Controls("TextBox1")
-        Select Case i
+        Select Case fieldName
             Case "供应商名称"
                 If D.Value IsNot Nothing Then
                     sFilter = "供应商名称 = '" & Replace(D.Value, "'", "''") & "'"
@@ -38,7 +38,6 @@ Partial Public Module UserCode
                     Tables("供应商选择_Table1").ApplyFilter = False
                 End If
         End Select
-        D = Nothing
         If sFilter > "" Then Tables("供应商选择_Table1").Filter = sFilter
     End Sub
 
@@ -166,10 +165,7 @@ Partial Public Module UserCode
     Public Sub Click_bb36b45c(ByVal e As Foxtable.ControlEventArgs)
         Forms("商品拆分").Open()
         MainTable = Tables("商品拆分")
-        Dim s As String
-        Dim Flag As Boolean = False
-        s = "是否审核 = " & Flag
-        If s > "" Then Tables("商品拆分").Filter = s
+        Tables("商品拆分").Filter = "是否审核 = False"
     End Sub
 
     Public Sub Click_bb371b36(ByVal e As Foxtable.ControlEventArgs)
@@ -185,15 +181,12 @@ Partial Public Module UserCode
     Public Sub Click_bb762d20(ByVal e As Foxtable.ControlEventArgs)
         Forms("库存盘点").Open()
         MainTable = Tables("库存盘点")
-        Dim s As String
-        Dim Flag As Boolean = False
-        s = "是否调库 = " & Flag
-        If s > "" Then Tables("库存盘点").Filter = s
+        Tables("库存盘点").Filter = "是否调库 = False"
     End Sub
 
     Public Sub Click_bbac1e63(ByVal e As Foxtable.ControlEventArgs)
         ' The row is added before the form opens so the form edits the new employee.
-        Dim newRow As Row = Tables("员工信息").AddNew()
+        Tables("员工信息").AddNew()
         Forms("添加员工").Open()
     End Sub
 
@@ -223,10 +216,7 @@ Partial Public Module UserCode
     Public Sub Click_bc1fad8a(ByVal e As Foxtable.ControlEventArgs)
         Forms("商品报溢").Open()
         MainTable = Tables("商品报溢")
-        Dim s As String
-        Dim Flag As Boolean = False
-        s = "是否审核 = " & Flag
-        If s > "" Then Tables("商品报溢").Filter = s
+        Tables("商品报溢").Filter = "是否审核 = False"
     End Sub
 
     ''' <summary>
@@ -366,9 +356,9 @@ Partial Public Module UserCode
             End If
 
             '结账时同时生成入账凭证,调整银行账户金额
-            Dim str5 As String = e.Form.Controls("ComboBox3").value
-            Dim srow2 As Foxtable.DataRow = DataTables("银行账户信息").Find("[名称] = '" & str5 & "'")
-            srow2("金额") = srow2("金额") + srow("收款金额")
+            Dim accountName As String = e.Form.Controls("ComboBox3").value
+            Dim accountRow As Foxtable.DataRow = DataTables("银行账户信息").Find("[名称] = '" & accountName & "'")
+            accountRow("金额") = accountRow("金额") + srow("收款金额")
 
             ' The order, the payment row and the bank accounts are saved in turn, so the arrears,
             ' the payment and the balance are all stored before the form closes.
@@ -412,8 +402,8 @@ Partial Public Module UserCode
     ''' Saves a merge document only when it has at least one detail row, then locks it.
     ''' </summary>
     Public Sub Click_c093cbab(ByVal e As Foxtable.ControlEventArgs)
-        Dim str1 As String = e.Form.Controls("TextBox1").value
-        Dim srow As Foxtable.DataRow = DataTables("整合明细").Find("整合单号 = " & str1)
+        Dim key As String = e.Form.Controls("TextBox1").value
+        Dim srow As Foxtable.DataRow = DataTables("整合明细").Find("整合单号 = " & key)
         Dim frow As Row = Tables("商品整合").Current
         If Not srow Is Nothing Then
             Tables("商品整合").Current.Save()
@@ -478,8 +468,8 @@ Partial Public Module UserCode
     ''' total, so a new order is fully owed until a payment is posted.
     ''' </summary>
     Public Sub Click_c57621f6(ByVal e As Foxtable.ControlEventArgs)
-        Dim str1 As String = e.Form.Controls("TextBox1").value
-        Dim srow As Foxtable.DataRow = DataTables("出库单明细").Find("出库单号 = " & str1)
+        Dim key As String = e.Form.Controls("TextBox1").value
+        Dim srow As Foxtable.DataRow = DataTables("出库单明细").Find("出库单号 = " & key)
         Dim frow As Row = Tables("出库单信息").Current
         If Not srow Is Nothing Then
             Dim strTotal As String = e.Form.Controls("TextBox7").value
@@ -518,7 +508,6 @@ Partial Public Module UserCode
         Else
             t.Filter = "出库单号 = " & m.Current("出库单号")
         End If
-        m = Nothing
 
 
         If r IsNot Nothing Then total = r("实收总金额")
