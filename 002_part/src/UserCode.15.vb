@@ -76,20 +76,20 @@ Partial Public Module UserCode
             Exit Sub
         End If
 
-        Dim value As Double = e.Form.Controls("TextBox1").value
+        Dim amount As Double = e.Form.Controls("TextBox1").value
 
-        Dim value2 As String = e.Form.Controls("ComboBox2").value
+        Dim accountName As String = e.Form.Controls("ComboBox2").value
 
-        Dim value3 As String = e.Form.Controls("ComboBox1").value
+        Dim operation As String = e.Form.Controls("ComboBox1").value
 
-        Dim row As DataRow = DataTables("银行账户信息").Find("[名称] = '" & value2 & "'")
+        Dim row As DataRow = DataTables("银行账户信息").Find("[名称] = '" & accountName & "'")
         ' A withdrawal lowers the account balance and a deposit raises it. For example, 1000 with
         ' a withdrawal of 200 gives 800. Any other type leaves the balance unchanged.
-        Select Case value3
+        Select Case operation
             Case "取款"
-                row("金额") = row("金额") - value
+                row("金额") = row("金额") - amount
             Case "存款"
-                row("金额") = row("金额") + value
+                row("金额") = row("金额") + amount
         End Select
 
         Tables("存取款信息").Current.Save()
@@ -138,9 +138,9 @@ Partial Public Module UserCode
         If FileSys.FileExists(path) Then
             tv.Load(path)
         End If
-        Dim value As String = Forms("拆分管理").Controls("ComboBox1").value
+        Dim warehouseId As String = Forms("拆分管理").Controls("ComboBox1").value
         ' Split goods are limited to the warehouse chosen on the 拆分管理 form.
-        Tables("拆分商品_Table1").Filter = "仓库ID = '" & value & "'"
+        Tables("拆分商品_Table1").Filter = "仓库ID = '" & warehouseId & "'"
 
     End Sub
 
@@ -199,8 +199,8 @@ Partial Public Module UserCode
         ' the header and the details are saved before the slip is locked.
         If Not row1 Is Nothing Then
 
-            Dim value As String = e.Form.Controls("TextBox4").value
-            row2("总金额") = value
+            Dim total As String = e.Form.Controls("TextBox4").value
+            row2("总金额") = total
             Tables("商品调拨").Current.Save()
             DataTables("调拨明细").Save()
             Tables("商品调拨").Current.Locked = True
@@ -221,18 +221,18 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_d216cb91(ByVal e As ControlEventArgs)
-        Dim value1 As String = e.Form.Controls("ComboBox6").value
-        If value1 Is Nothing Then
+        Dim warehouseId As String = e.Form.Controls("ComboBox6").value
+        If warehouseId Is Nothing Then
             MessageBox.Show("存放仓库不能为空!")
             Exit Sub
         End If
         Dim row1 As Row = Tables("商品资料").Current.Clone
 
-        Dim value As String = e.Form.Controls("TextBox1").value
+        Dim productCode As String = e.Form.Controls("TextBox1").value
 
-        Dim value2 As String = e.Form.Controls("NumericComboBox3").value
+        Dim quantity As String = e.Form.Controls("NumericComboBox3").value
 
-        Dim row2 As DataRow = DataTables("商品资料").Find("[仓库ID]  = '" & value1 & "'And [商品编号] = '" & value & "'")
+        Dim row2 As DataRow = DataTables("商品资料").Find("[仓库ID]  = '" & warehouseId & "'And [商品编号] = '" & productCode & "'")
 
         ' Goods rows are unique per warehouse and item number. On a clash the pending edit is
         ' discarded and nothing is saved.
@@ -242,8 +242,8 @@ Partial Public Module UserCode
             Exit Sub
 
         End If
-        row1("库存数量") = value2
-        row1("仓库ID") = value1
+        row1("库存数量") = quantity
+        row1("仓库ID") = warehouseId
 
         Tables("商品资料").Current.Save()
     End Sub
@@ -319,11 +319,11 @@ Partial Public Module UserCode
 
     Public Sub Click_d5a65878(ByVal e As ControlEventArgs)
 
-        Dim str1 As String = e.Form.Controls("ComboBox1").value
+        Dim fieldName As String = e.Form.Controls("ComboBox1").value
         Dim ftr As String
 
         Dim ta As Object = e.Form.Controls("TextBox1")
-        Select Case str1
+        Select Case fieldName
             Case "客户名称"
                 If ta.Value IsNot Nothing Then
                     ftr = "客户名称 = " & "'" & Replace(ta.Value, "'", "''") & "'"
@@ -367,7 +367,6 @@ Partial Public Module UserCode
                     Tables("客户基本资料").ApplyFilter = False
                 End If
         End Select
-        ta = Nothing
 
         ' An unset ftr compares equal to "", so the existing filter is replaced only when a branch
         ' built a new one. An empty text box instead turns filtering off.
