@@ -107,12 +107,12 @@ Partial Public Module UserCode
 
     Public Sub Click_df037dd6(ByVal e As Foxtable.ControlEventArgs)
 
-        Dim TextDh As String = e.Form.Controls("TextBox1").value
+        Dim docNo As String = e.Form.Controls("TextBox1").value
         ' Saving goes ahead only when at least one 报损明细 row carries the number in TextBox1. An
         ' empty document is refused.
-        Dim BsRow As DataRow = DataTables("报损明细").Find("报损单号 = " & TextDh)
+        Dim detailRow As DataRow = DataTables("报损明细").Find("报损单号 = " & docNo)
         Dim TableRow As Row = Tables("商品报损").Current
-        If BsRow IsNot Nothing Then
+        If detailRow IsNot Nothing Then
             ' The master row is saved before its details, then locked so it cannot be edited after
             ' saving.
             Tables("商品报损").Current.Save()
@@ -167,13 +167,13 @@ Partial Public Module UserCode
 
     Public Sub Click_df93a88e(ByVal e As Foxtable.ControlEventArgs)
 
-        Dim StrRy As String = e.Form.Controls("ComboBox1").value  '盘点仓库
+        Dim warehouseId As String = e.Form.Controls("ComboBox1").value  '盘点仓库
         ' Only a missing selection is refused. If the warehouse has no products, nothing is added,
         ' nothing is saved, and no message is shown.
-        If StrRy IsNot Nothing Then
+        If warehouseId IsNot Nothing Then
             Dim rowfrom As DataRow
-            Dim strPdDh As String = e.Form.Controls("TextBox1").value '盘点单号
-            Dim rowsSelected As List(Of DataRow) = DataTables("商品资料").Select("仓库ID ='" & StrRy & "'") '筛选货品资料仓库字段相同的商品
+            Dim countNo As String = e.Form.Controls("TextBox1").value '盘点单号
+            Dim rowsSelected As List(Of DataRow) = DataTables("商品资料").Select("仓库ID ='" & warehouseId & "'") '筛选货品资料仓库字段相同的商品
             If rowsSelected.Count > 0 Then
 
                 For Each rowfrom In rowsSelected
@@ -189,7 +189,7 @@ Partial Public Module UserCode
                     Next
 
                     '写入盘点单号
-                    rowpd("盘点单号") = strPdDh
+                    rowpd("盘点单号") = countNo
                 Next
 
 
@@ -243,17 +243,17 @@ Partial Public Module UserCode
 
     Public Sub NodeMouseDoubleClick_dfea800e(ByVal e As Foxtable.TreeViewEventArgs)
 
-        Dim str As String = Forms("拆分管理").Controls("ComboBox1").value
-        Dim Type As String = e.Node.Text  '拆分管理表中的商品类型
+        Dim warehouseId As String = Forms("拆分管理").Controls("ComboBox1").value
+        Dim productType As String = e.Node.Text  '拆分管理表中的商品类型
         ' A level-0 node filters by warehouse only. Deeper nodes also filter by the node text as
         ' the product type.
         If e.Node.Level = 0 Then
 
-            Tables("拆分商品_Table1").Filter = "[仓库ID] = '" & str & "'"
+            Tables("拆分商品_Table1").Filter = "[仓库ID] = '" & warehouseId & "'"
 
         Else
 
-            Tables("拆分商品_Table1").Filter = "[商品类型] = '" & Type & "' And [仓库ID] = '" & str & "'"
+            Tables("拆分商品_Table1").Filter = "[商品类型] = '" & productType & "' And [仓库ID] = '" & warehouseId & "'"
 
         End If
 
@@ -379,15 +379,15 @@ Partial Public Module UserCode
 
     Public Sub NodeMouseDoubleClick_e456155e(ByVal e As Foxtable.TreeViewEventArgs)
 
-        Dim str As String = Forms("拆分管理").Controls("ComboBox1").value
-        Dim Type As String = e.Node.Text  '拆分管理表中的商品类型
+        Dim warehouseId As String = Forms("拆分管理").Controls("ComboBox1").value
+        Dim productType As String = e.Node.Text  '拆分管理表中的商品类型
         If e.Node.Level = 0 Then
 
-            Tables("被拆分商品_Table1").Filter = "[仓库ID] = '" & str & "'"
+            Tables("被拆分商品_Table1").Filter = "[仓库ID] = '" & warehouseId & "'"
 
         Else
 
-            Tables("被拆分商品_Table1").Filter = "[商品类型] = '" & Type & "' And [仓库ID] = '" & str & "'"
+            Tables("被拆分商品_Table1").Filter = "[商品类型] = '" & productType & "' And [仓库ID] = '" & warehouseId & "'"
 
         End If
 
@@ -506,8 +506,8 @@ Partial Public Module UserCode
 
     Public Sub Click_e62fd16c(ByVal e As Foxtable.ControlEventArgs)
 
-        Dim Row As Row = Tables("商品报溢").AddNew()
-        Row("报溢日期") = Now()
+        Dim r As Row = Tables("商品报溢").AddNew()
+        r("报溢日期") = Now()
 
         '报溢单号与报溢明细建立主从子表的嵌套关系
         Dim tbl As Table = Tables("报溢明细")
