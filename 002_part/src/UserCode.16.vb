@@ -111,7 +111,6 @@ Partial Public Module UserCode
         ' Saving goes ahead only when at least one 报损明细 row carries the number in TextBox1. An
         ' empty document is refused.
         Dim detailRow As DataRow = DataTables("报损明细").Find("报损单号 = " & docNo)
-        Dim TableRow As Row = Tables("商品报损").Current
         If detailRow IsNot Nothing Then
             ' The master row is saved before its details, then locked so it cannot be edited after
             ' saving.
@@ -618,14 +617,7 @@ Partial Public Module UserCode
         Forms("商品报损").Open()
         MainTable = Tables("商品报损")
 
-        Dim shxx As Boolean
-        shxx = False '是否审核
-        Dim shzt As String = "是否审核 = " & shxx
-        If shzt > "" Then
-
-            Tables("商品报损").Filter = shzt
-
-        End If
+        Tables("商品报损").Filter = "是否审核 = False"
 
     End Sub
 
