@@ -39,43 +39,43 @@ Partial Public Module UserCode
 
 
         Dim filterType As String = e.Form.Controls("ComboBox1").value
-        Dim ctl1 As Object = e.Form.Controls("TextBox1")
-        Dim strTemp As String
+        Dim searchBox As Object = e.Form.Controls("TextBox1")
+        Dim filter As String
 
         Select Case filterType
             Case "商品编号"
-                If ctl1.Value IsNot Nothing Then
+                If searchBox.Value IsNot Nothing Then
                     ' Single quotes are doubled so the value stays inside the literal. For
                     ' example, a'b becomes 'a''b'.
-                    strTemp = "商品编号 = '" & CStr(ctl1.Value).Replace("'", "''") & "'"
+                    filter = "商品编号 = '" & CStr(searchBox.Value).Replace("'", "''") & "'"
                 Else
                     Tables("商品资料").ApplyFilter = False
                 End If
 
             Case "商品名称"
-                If ctl1.Value IsNot Nothing Then
-                    strTemp = "商品名称 = '" & CStr(ctl1.Value).Replace("'", "''") & "'"
+                If searchBox.Value IsNot Nothing Then
+                    filter = "商品名称 = '" & CStr(searchBox.Value).Replace("'", "''") & "'"
                 Else
                     Tables("商品资料").ApplyFilter = False
                 End If
 
             Case "所属仓库"
-                If ctl1.Value IsNot Nothing Then
-                    strTemp = "仓库ID = '" & CStr(ctl1.Value).Replace("'", "''") & "'"
+                If searchBox.Value IsNot Nothing Then
+                    filter = "仓库ID = '" & CStr(searchBox.Value).Replace("'", "''") & "'"
                 Else
                     Tables("商品资料").ApplyFilter = False
                 End If
 
             Case "条形码"
-                If ctl1.Value IsNot Nothing Then
-                    strTemp = "条形码 = '" & CStr(ctl1.Value).Replace("'", "''") & "'"
+                If searchBox.Value IsNot Nothing Then
+                    filter = "条形码 = '" & CStr(searchBox.Value).Replace("'", "''") & "'"
                 Else
                     Tables("商品资料").ApplyFilter = False
                 End If
 
             Case "拼音码"
-                If ctl1.Value IsNot Nothing Then
-                    strTemp = "拼音码 = '" & CStr(ctl1.Value).Replace("'", "''") & "'"
+                If searchBox.Value IsNot Nothing Then
+                    filter = "拼音码 = '" & CStr(searchBox.Value).Replace("'", "''") & "'"
                 Else
                     Tables("商品资料").ApplyFilter = False
                 End If
@@ -83,9 +83,9 @@ Partial Public Module UserCode
 
         End Select
 
-        ' When the box is empty, strTemp stays Nothing and the filter is cleared above instead. A
+        ' When the box is empty, filter stays Nothing and ApplyFilter is turned off above instead. A
         ' ComboBox choice outside these cases leaves the current filter unchanged.
-        If strTemp > "" Then Tables("商品资料").Filter = strTemp
+        If filter > "" Then Tables("商品资料").Filter = filter
 
 
     End Sub
@@ -146,7 +146,7 @@ Partial Public Module UserCode
     Public Sub AfterSelectNode_ef18c5d1(ByVal e As Foxtable.TreeViewEventArgs)
 
         Dim tvModule As WinForm.TreeView = e.Form.Controls("TreeView1")
-        Dim tvListname As WinForm.TreeView = e.Form.Controls("TreeView2")
+        Dim userTree As WinForm.TreeView = e.Form.Controls("TreeView2")
 
         Dim dr As DataRow
         If e.Node.Level = 0 Then
@@ -164,7 +164,7 @@ Partial Public Module UserCode
 
 
         Dim n As WinForm.TreeNode
-        For Each n In tvListname.AllNodes
+        For Each n In userTree.AllNodes
             n.Checked = list.Contains(n.Name)
 
         Next
@@ -255,12 +255,12 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub NodeMouseDoubleClick_f1532378(ByVal e As Foxtable.TreeViewEventArgs)
-        Dim Value As String = e.Node.Text
+        Dim productType As String = e.Node.Text
         If e.Node.Level = 0 Then  '如果是一级节点
             tables("商品资料").Filter = ""
         Else                           '如果是二级节点
             ' Second-level nodes filter by their own text. The top node clears the filter.
-            tables("商品资料").Filter = "[商品类型] = '" & Value & "'"
+            tables("商品资料").Filter = "[商品类型] = '" & productType & "'"
         End If
     End Sub
 
@@ -390,11 +390,11 @@ Partial Public Module UserCode
 
     Public Sub Click_f578de9d(ByVal e As Foxtable.ControlEventArgs)
         Dim tv As WinForm.TreeView = e.Form.Controls("TreeView1")
-        Dim SelectNode As WinForm.TreeNode = tv.SelectedNode
-        If SelectNode Is Nothing Then Exit Sub
+        Dim node As WinForm.TreeNode = tv.SelectedNode
+        If node Is Nothing Then Exit Sub
 
-        SelectNode = SelectNode.Nodes.Add("新节点")
-        tv.SelectedNode = SelectNode
+        node = node.Nodes.Add("新节点")
+        tv.SelectedNode = node
         tv.Select()
         tv.BeginEdit()
 
