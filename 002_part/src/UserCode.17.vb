@@ -145,7 +145,6 @@ Partial Public Module UserCode
 
     Public Sub AfterSelectNode_ef18c5d1(ByVal e As Foxtable.TreeViewEventArgs)
 
-        Dim tvModule As WinForm.TreeView = e.Form.Controls("TreeView1")
         Dim userTree As WinForm.TreeView = e.Form.Controls("TreeView2")
 
         Dim dr As DataRow
