@@ -350,7 +350,7 @@ Partial Public Module UserCode
 
         ' The node text becomes the customer category at every tree level. Both branches assign
         ' the same value.
-        Dim Name As String = CType(e.Node, Foxtable.CustomTreeNodeProperty).Text
+        Dim Name As String = e.Node.Text
 
         If e.Node.Level = 0 Then
 

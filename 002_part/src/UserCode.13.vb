@@ -321,7 +321,7 @@ Partial Public Module UserCode
         Dim CurrentRow As Foxtable.Row = Foxtable.GlobalProperties.Tables("商品资料").Current
         Dim NodeName As String
 
-        NodeName = CType(e.Node, CustomTreeNodeProperty).Text
+        NodeName = e.Node.Text
         ' Nodes at every level write their own text as the product type.
         If e.Node.Level = 0 Then
             CurrentRow("商品类型") = NodeName

@@ -61,7 +61,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub NodeMouseDoubleClick_2c880dbc(ByVal e As Foxtable.TreeViewEventArgs) '双击树形节点触发的事件。
-        Dim Str As String = DirectCast(e.Node, CustomTreeNodeProperty).Text '变量Str就用来表示我们在树形控件单击的节点的包含的值
+        Dim Str As String = e.Node.Text '变量Str就用来表示我们在树形控件单击的节点的包含的值
         ' The root node clears the filter. Any other node text must equal a 客户分类 value exactly to
         ' match rows.
         If e.Node.Level = 0 Then '当双击根目录 "全部",查寻所有单号
@@ -237,7 +237,7 @@ Partial Public Module UserCode
         Dim Str, Id As String
         ' Even at the root node the list stays limited to the warehouse chosen on the 报溢管理 form.
         Id = GlobalProperties.Forms("报溢管理").Controls("ComboBox1").value
-        Str = DirectCast(e.Node, CustomTreeNodeProperty).Text '变量Str就用来表示我们在树形控件单击的节点的包含的值
+        Str = e.Node.Text '变量Str就用来表示我们在树形控件单击的节点的包含的值
         If e.Node.Level = 0 Then '当双击根目录 "全部",查寻所有单号
             GlobalProperties.Tables("报溢商品_Table1").Filter = "[仓库ID] = '" & Id & "'"
         Else '否则当双击选中某个节点,会查询当前的单号

@@ -4,14 +4,6 @@
 Imports System.Collections.Generic
 Imports System.Linq
 
-Namespace Foxtable
-
-    Public MustInherit Class CustomTreeNodeProperty
-        Public Property Text As String
-    End Class
-
-End Namespace
-
 Namespace Foxtable.WinForm
 
     Public Class Form
@@ -266,7 +258,7 @@ Namespace Foxtable.WinForm
     End Class
 
     Public Class TreeNode
-        Inherits CustomTreeNodeProperty
+        Public Property Text As String
         Public Property Name As String
         Public Property Checked As Boolean
         Public Property Expanded As Boolean
