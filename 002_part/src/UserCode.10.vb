@@ -329,8 +329,7 @@ End Sub
 Public Sub Click_807539d2(ByVal e As  Foxtable.ControlEventArgs)
 	 GlobalProperties.Forms("入库单信息").Open()
     GlobalProperties.MainTable = GlobalProperties.Tables("入库单信息")
-    ' The filter "是否结账 = False" lists receipts that are not yet
-    ' settled.
+    ' Only receipts not yet settled are listed.
     GlobalProperties.Tables("入库单信息").Filter = "是否结账 = False"
 End Sub
 #End Region

@@ -187,8 +187,7 @@ Partial Public Module UserCode
         '单击 标签:出库单信息
         Forms("出库单信息").Open()
         MainTable = Tables("出库单信息")
-        ' The filter "是否结账 = False" means only unsettled
-        ' rows are shown.
+        ' Only unsettled orders are listed.
         Tables("出库单信息").Filter = "是否结账 = False"
 
     End Sub
